@@ -604,8 +604,8 @@ Partial Friend Class F_CARPET_BlockToLayout
                         End If
                     Next
                     ' The largest viewport wins. A later one replaces it only if its area is at
-                    ' least as large and it fits the paper. The valid flag is overwritten for each
-                    ' later viewport, so it reflects the last comparison.
+                    ' least as large and it fits the paper; smaller ones and those outside the
+                    ' paper are passed over, and validity is judged on the chosen one below.
                     For Each tVP As ObjectId In tVPList
                         Dim tCurVP As Viewport = CType(tDBTrans.GetObject(tVP, OpenMode.ForRead), Viewport)
                         Dim tCurVPArea As Double = tCurVP.Width * tCurVP.Height
@@ -624,8 +624,6 @@ Partial Friend Class F_CARPET_BlockToLayout
                                 tSelVPheight = tCurVP.Height
                                 tSelVPID = tVP
                                 tLayoutValid = True
-                            Else
-                                tLayoutValid = False
                             End If
                         End If
                     Next
