@@ -1651,7 +1651,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
             ' skipped with a warning.
             If String.IsNullOrWhiteSpace(carpRef) = False Then
                 If My.Computer.FileSystem.FileExists(carpRef) Then
-                    carpRefData = extractSheet(carpRef)
+                    carpRefData = If(extractSheet(carpRef), New Dictionary(Of String, String))
                     Form.tRefData = carpRefData
                 End If
             End If
