@@ -975,9 +975,9 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                                         End If
 
                                         carpList.Add(carpet)
-                                        ' The polyline is appended to model space on the first
-                                        ' pass of the loop; later passes only add vertices.
-                                        If cycInd = 0 Then
+                                        ' The polyline is appended to model space with the first
+                                        ' accepted carpet; later carpets only add vertices.
+                                        If drawLine.ObjectId.IsNull Then
                                             drawLine.SetDatabaseDefaults()
                                             myBtr.AppendEntity(drawLine)
                                             tr1.AddNewlyCreatedDBObject(drawLine, True)
