@@ -1800,9 +1800,8 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                     For Each carpI As myCarpet In carpList.Values
                         If String.IsNullOrWhiteSpace(carpI.Pos) = False Then
 
-                            ' A position seen twice here goes to the multi list. The loop below
-                            ' then drops every multi position from the on-line list, so each
-                            ' position is either on exactly one cart or flagged.
+                            ' A position seen twice here goes to the multi list. Carpets on several
+                            ' carts stay in the on-line list too, so they are listed orange.
                             If Form.tOnLineCarpList.ContainsKey(carpI.Pos) = False Then
                                 Form.tOnLineCarpList.Add(carpI.Pos, carpI)
                             Else
@@ -1814,12 +1813,6 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                                 Form.tAllCarpList.Add(carpI.Pos, carpI)
                             End If
 
-                        End If
-                    Next
-
-                    For Each carpI As myCarpet In Form.tOnMultLineCarpList.Values
-                        If Form.tOnLineCarpList.ContainsKey(carpI.Pos) Then
-                            Form.tOnLineCarpList.Remove(carpI.Pos)
                         End If
                     Next
 
@@ -1895,8 +1888,8 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                 Dim listI As New ListViewItem(carpI.Key)
                 listI.SubItems.Add(carpI.Key)
 
-                ' Every listed carpet missing from the on-line list is shown red. After the
-                ' removal above, that covers off-line carpets and carpets on several carts.
+                ' Every listed carpet missing from the on-line list is shown red, a carpet on
+                ' several carts orange.
                 If Form.tOnLineCarpList.ContainsKey(carpI.Key) = False Then
                     listI.BackColor = System.Drawing.Color.FromArgb(255, 128, 128)
                 Else
