@@ -975,9 +975,9 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                                         End If
 
                                         carpList.Add(carpet)
-                                        ' The polyline is appended to model space on the first
-                                        ' pass of the loop; later passes only add vertices.
-                                        If cycInd = 0 Then
+                                        ' The polyline is appended to model space with the first
+                                        ' accepted carpet; later carpets only add vertices.
+                                        If drawLine.ObjectId.IsNull Then
                                             drawLine.SetDatabaseDefaults()
                                             myBtr.AppendEntity(drawLine)
                                             tr1.AddNewlyCreatedDBObject(drawLine, True)
@@ -1651,7 +1651,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
             ' skipped with a warning.
             If String.IsNullOrWhiteSpace(carpRef) = False Then
                 If My.Computer.FileSystem.FileExists(carpRef) Then
-                    carpRefData = extractSheet(carpRef)
+                    carpRefData = If(extractSheet(carpRef), New Dictionary(Of String, String))
                     Form.tRefData = carpRefData
                 End If
             End If
@@ -1800,9 +1800,8 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                     For Each carpI As myCarpet In carpList.Values
                         If String.IsNullOrWhiteSpace(carpI.Pos) = False Then
 
-                            ' A position seen twice here goes to the multi list. The loop below
-                            ' then drops every multi position from the on-line list, so each
-                            ' position is either on exactly one cart or flagged.
+                            ' A position seen twice here goes to the multi list. Carpets on several
+                            ' carts stay in the on-line list too, so they are listed orange.
                             If Form.tOnLineCarpList.ContainsKey(carpI.Pos) = False Then
                                 Form.tOnLineCarpList.Add(carpI.Pos, carpI)
                             Else
@@ -1814,12 +1813,6 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                                 Form.tAllCarpList.Add(carpI.Pos, carpI)
                             End If
 
-                        End If
-                    Next
-
-                    For Each carpI As myCarpet In Form.tOnMultLineCarpList.Values
-                        If Form.tOnLineCarpList.ContainsKey(carpI.Pos) Then
-                            Form.tOnLineCarpList.Remove(carpI.Pos)
                         End If
                     Next
 
@@ -1895,8 +1888,8 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                 Dim listI As New ListViewItem(carpI.Key)
                 listI.SubItems.Add(carpI.Key)
 
-                ' Every listed carpet missing from the on-line list is shown red. After the
-                ' removal above, that covers off-line carpets and carpets on several carts.
+                ' Every listed carpet missing from the on-line list is shown red, a carpet on
+                ' several carts orange.
                 If Form.tOnLineCarpList.ContainsKey(carpI.Key) = False Then
                     listI.BackColor = System.Drawing.Color.FromArgb(255, 128, 128)
                 Else
