@@ -8,7 +8,7 @@ runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tool
 results="$(mktemp -d)/results.xml"
 export MONO_IOMAP=all
 status=0
-xvfb-run -a -s "-screen 0 1600x1000x24" mono "$runner" tests/TORTERIOCBox.Tests/bin/Debug/net48/TORTERIOCBox.Tests.dll \
+timeout 1800 xvfb-run -a -s "-screen 0 1600x1000x24" mono "$runner" tests/TORTERIOCBox.Tests/bin/Debug/net48/TORTERIOCBox.Tests.dll \
   -parallel none -noshadow -xml "$results" "$@" || status=$?
 count() { grep -o "<assembly [^>]* $1=\"[0-9]*\"" "$results" | grep -o "$1=\"[0-9]*\"" | grep -o "[0-9]*" || echo 0; }
 total=$(count total); passed=$(count passed); failed=$(count failed)
