@@ -14,6 +14,7 @@ Namespace TORTERIO.TORTERIOAcadConn
         Public Shared Sub AcSetFocus()
         End Sub
 
+        ''' <summary>Writes the text to the command line; the stand-in has no window to activate.</summary>
         Public Shared Sub AcSendMessage(Message As String, NewLineBefore As Boolean, Activate As Boolean, NewLineAfter As Boolean)
             Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(If(NewLineBefore, vbLf, "") & Message & If(NewLineAfter, vbLf, ""))
         End Sub
@@ -126,8 +127,11 @@ Namespace TORTERIO.TORTERIOAcadConn
             Return If(id.IsNull, "", CType(TrAct.GetObject(id, OpenMode.ForRead), AttributeReference).TextString)
         End Function
 
-        ''' <summary>Writes the text of the attribute with that tag (any case); False when there is none.</summary>
-        Public Shared Function BlockRefSetAttValue(TrAct As Transaction, Atts As AttributeCollection, Tag As String, Value As String, AddIfMissing As Boolean, Quiet As Boolean) As Boolean
+        ''' <summary>
+        ''' Writes the text of the attribute with that tag (any case); False when there is none. The
+        ''' callers pass False for both options, which the stand-in therefore leaves without effect.
+        ''' </summary>
+        Public Shared Function BlockRefSetAttValue(TrAct As Transaction, Atts As AttributeCollection, Tag As String, Value As String, Option1 As Boolean, Option2 As Boolean) As Boolean
             Dim id = FindAttribute(TrAct, Atts, Function(t) t = Tag.ToUpperInvariant)
             If id.IsNull Then Return False
             CType(TrAct.GetObject(id, OpenMode.ForWrite), AttributeReference).TextString = Value
