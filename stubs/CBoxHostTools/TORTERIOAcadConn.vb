@@ -34,19 +34,22 @@ Namespace TORTERIO.TORTERIOAcadConn
             Return New SelectionFilter(values.ToArray)
         End Function
 
+        ''' <summary>All objects matching the filter, or those of one pick (asked with the message) when UserSelects.</summary>
+        Private Shared Function Selection(Ed As Editor, f As SelectionFilter, UserSelects As Boolean, Message As String) As PromptSelectionResult
+            If Not UserSelects Then Return Ed.SelectAll(f)
+            Ed.WriteMessage(vbLf & Message)
+            Return Ed.GetSelection(f)
+        End Function
+
         ''' <summary>All matching objects, or those of one pick when UserSelects; Nothing when none match.</summary>
         Public Shared Function getSelectionSet_ByObjectType(Ed As Editor, ObjectType As String, LayerFilter As String, ModelSpaceOnly As Boolean, UserSelects As Boolean, Message As String) As SelectionSet
-            Dim f = Filter(ObjectType, LayerFilter.Replace(";", ","), ModelSpaceOnly)
-            If UserSelects Then Ed.WriteMessage(vbLf & Message)
-            Return If(UserSelects, Ed.GetSelection(f), Ed.SelectAll(f)).Value
+            Return Selection(Ed, Filter(ObjectType, LayerFilter.Replace(";", ","), ModelSpaceOnly), UserSelects, Message).Value
         End Function
 
         ''' <summary>Block references by block names and layers (";" or "," lists, wildcards); an empty collection when none match.</summary>
         Public Shared Function getSelectionSet_ByDynamicBlockNames(Ed As Editor, TrAct As Transaction, BlockNames As String, LayerFilter As String, ModelSpaceOnly As Boolean, UserSelects As Boolean, Message As String) As ObjectIdCollection
-            Dim f = Filter("INSERT", LayerFilter.Replace(";", ","), ModelSpaceOnly, BlockNames)
-            If UserSelects Then Ed.WriteMessage(vbLf & Message)
             Dim ids As New ObjectIdCollection
-            Dim res = If(UserSelects, Ed.GetSelection(f), Ed.SelectAll(f))
+            Dim res = Selection(Ed, Filter("INSERT", LayerFilter.Replace(";", ","), ModelSpaceOnly, BlockNames), UserSelects, Message)
             If res.Status = PromptStatus.OK Then Array.ForEach(res.Value.GetObjectIds, AddressOf ids.Add)
             Return ids
         End Function

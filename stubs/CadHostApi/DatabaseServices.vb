@@ -716,7 +716,7 @@ Namespace Teigha.DatabaseServices
 
         Public ReadOnly Property LayoutCount As Integer
             Get
-                Return Dict.Entries.Where(Function(e) Not e.Value.IsErased).Count
+                Return Dict.Cast(Of DBDictionaryEntry).Count
             End Get
         End Property
 

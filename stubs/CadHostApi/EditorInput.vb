@@ -138,7 +138,7 @@ Namespace Bricscad.EditorInput
                 Case DxfCode.Start : Return e.ObjectId.ObjectClass.DxfName
                 Case DxfCode.LayerName : Return e.Layer
                 Case DxfCode.LayoutName : Return layout.LayoutName
-                Case DxfCode.BlockName : Return If(TryCast(e, BlockReference)?.Name, Nothing)
+                Case DxfCode.BlockName : Return TryCast(e, BlockReference)?.Name
             End Select
             Throw New NotSupportedException("DXF code " & code)
         End Function
