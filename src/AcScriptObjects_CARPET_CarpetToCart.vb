@@ -692,7 +692,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                                         Case AppSettings.getSharedInstance.AttName_CarpetLength.ToUpper
                                             ' An unreadable length leaves 0, which generateGrid
                                             ' later treats as an invalid carpet.
-                                            Double.TryParse(attRef.TextString, System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, attLengthDec)
+                                            attLengthDec = Val(attRef.TextString.Replace(",", "."))
                                     End Select
 
                                     ' The type lookup is exact and case-sensitive. The thickness

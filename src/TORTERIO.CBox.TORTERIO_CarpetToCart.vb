@@ -372,16 +372,15 @@ Friend Class F_CARPET_CarpetToCart
             onLineCarp.BackColor = Color.FromArgb(255, 242, 204)
             offLineCarp.BackColor = Color.White
             For Each tmpRow As DataGridViewRow In Me.DGV_Result.Rows
-                Dim tmpClr As Color = tmpRow.DefaultCellStyle.ForeColor
                 ' Column 5 holds the carpet Pos and column 3 holds "Summe:" on sum rows. Sum rows,
                 ' and rows with an empty column 3, keep their style.
                 If tmpRow.Cells(5).Value IsNot Nothing AndAlso highlightIDs.Contains(tmpRow.Cells(5).Value.ToString) Then
-                    tmpRow.DefaultCellStyle = onLineCarp
+                    tmpRow.DefaultCellStyle.BackColor = onLineCarp.BackColor
                 ElseIf tmpRow.Cells(3).Value IsNot Nothing AndAlso tmpRow.Cells(3).Value.ToString.Trim <> "Summe:" Then
-                    tmpRow.DefaultCellStyle = offLineCarp
+                    tmpRow.DefaultCellStyle.BackColor = offLineCarp.BackColor
                 End If
-                tmpRow.DefaultCellStyle.ForeColor = tmpClr
             Next
+            Me.DGV_Result.Invalidate()
         End If
     End Sub
 
@@ -433,13 +432,14 @@ Friend Class F_CARPET_CarpetToCart
                 offLineCarp.BackColor = Color.White
                 For Each tmpRow As DataGridViewRow In Me.DGV_Result.Rows
                     If tmpRow.Cells(5).Value IsNot Nothing AndAlso highlightIDs.Contains(tmpRow.Cells(5).Value.ToString) Then
-                        tmpRow.DefaultCellStyle = onLineCarp
+                        tmpRow.DefaultCellStyle.BackColor = onLineCarp.BackColor
                     ElseIf tmpRow.Cells(5).Value IsNot Nothing AndAlso tmpRow.Cells(5).Value.ToString = tmpID Then
-                        tmpRow.DefaultCellStyle = selectedOnLineCarp
+                        tmpRow.DefaultCellStyle.BackColor = selectedOnLineCarp.BackColor
                     ElseIf tmpRow.Cells(3).Value IsNot Nothing AndAlso tmpRow.Cells(3).Value.ToString.Trim <> "Summe:" Then
-                        tmpRow.DefaultCellStyle = offLineCarp
+                        tmpRow.DefaultCellStyle.BackColor = offLineCarp.BackColor
                     End If
                 Next
+                Me.DGV_Result.Invalidate()
             End If
         End If
     End Sub

@@ -245,9 +245,12 @@ Public Class CarpetToCartTests
                    u.ClickOn(W.LB_Lines, Sub() W.LB_Lines.SelectedIndex = 0)
                    Assert.Equal({"P1", "P2"}, Carpets.Where(Function(c) c.Value = Color.LightSteelBlue).Select(Function(c) c.Key))
                    Assert.Equal({Mate, Mate, Color.White}, {"P1", "P2", "P3"}.Select(Function(p) Row(p).DefaultCellStyle.BackColor))
+                   ' Each row keeps its own text colour: P2 passes cart 1's area.
+                   Assert.Equal({Color.Empty, Color.Red, Color.Empty}, {"P1", "P2", "P3"}.Select(Function(p) Row(p).DefaultCellStyle.ForeColor))
                    u.ClickOn(W.LSTV_Carpets, Sub() W.LSTV_Carpets.Items(1).Selected = True)
                    Assert.Equal("1", W.LB_Lines.SelectedItem)
                    Assert.Equal({Mate, Picked, Color.White}, {"P1", "P2", "P3"}.Select(Function(p) Row(p).DefaultCellStyle.BackColor))
+                   Assert.Equal({Color.Empty, Color.Red, Color.Empty}, {"P1", "P2", "P3"}.Select(Function(p) Row(p).DefaultCellStyle.ForeColor))
                    u.ClickOn(W.LSTV_Carpets, Sub() W.LSTV_Carpets.Items(2).Selected = True)
                    Assert.Equal("2", W.LB_Lines.SelectedItem)
                    Assert.Equal({Color.White, Color.White, Picked}, {"P1", "P2", "P3"}.Select(Function(p) Row(p).DefaultCellStyle.BackColor))
@@ -345,13 +348,13 @@ Public Class CarpetToCartTests
     <Fact>
     Public Sub CarpetDiameterUsesTheCartCoreAndTheTableThickness()
         UI.Run(Sub()
-                   ' Cart 1 has a 12.5 cm core; "Sisal" is not in the table; cart 2 carries a carpet of length 0.
+                   ' Cart 1 has a 12.5 cm core; A's length has a decimal comma; "Sisal" is not in the table; cart 2 carries a carpet of length 0.
                    Dim u = D.Start(New D().Cart("1", 1, 0, "9", "12,5").Cart("2", 1, 20, "9").
-                       Carpet("A", 10, 0, "Velours", "20").Carpet("B", 10, 5, "Sisal", "15").Carpet("C", 10, 20, "Velours", "0").
+                       Carpet("A", 10, 0, "Velours", "12,5").Carpet("B", 10, 5, "Sisal", "15").Carpet("C", 10, 20, "Velours", "0").
                        Line(1, 0, 10.5, 0, 10.5, 5).Line(1, 20, 10.5, 20), Thickness())
-                   Assert.Equal("12.50", Row("A").Cells(2).Value)
-                   Assert.Equal(Math.Round(D.Diameter(20, 8.5, 12.5), 2, MidpointRounding.AwayFromZero), CDbl(Row("A").Cells(3).Value))
-                   Assert.Equal(D.Footprint(20, 8.5, 12.5), CDbl(Row("A").Cells(4).Value))
+                   Assert.Equal({"12.50", "12.50"}, {Row("A").Cells(0).Value, Row("A").Cells(2).Value})
+                   Assert.Equal(Math.Round(D.Diameter(12.5, 8.5, 12.5), 2, MidpointRounding.AwayFromZero), CDbl(Row("A").Cells(3).Value))
+                   Assert.Equal(D.Footprint(12.5, 8.5, 12.5), CDbl(Row("A").Cells(4).Value))
                    Assert.Equal(0.016, CDbl(Row("B").Cells(4).Value))
                    Assert.Equal(3, W.DGV_Result.Rows.Count)
                    Assert.True(W.TB_NoRefData.Visible)
