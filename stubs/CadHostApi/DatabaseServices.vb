@@ -183,11 +183,6 @@ Namespace Teigha.DatabaseServices
                 Return pIds.Count
             End Get
         End Property
-        Default Public ReadOnly Property Item(index As Integer) As ObjectId
-            Get
-                Return pIds(index)
-            End Get
-        End Property
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return pIds.GetEnumerator
         End Function
@@ -202,11 +197,6 @@ Namespace Teigha.DatabaseServices
         Public ReadOnly Property Count As Integer
             Get
                 Return pItems.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(index As Integer) As DBObject
-            Get
-                Return pItems(index)
             End Get
         End Property
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -446,11 +436,6 @@ Namespace Teigha.DatabaseServices
                 Return pDatabase
             End Get
         End Property
-        Public ReadOnly Property OwnerId As ObjectId
-            Get
-                Return If(pOwner Is Nothing, ObjectId.Null, pOwner.ObjectId)
-            End Get
-        End Property
         Public ReadOnly Property IsErased As Boolean
             Get
                 Return pErased
@@ -641,10 +626,6 @@ Namespace Teigha.DatabaseServices
             Entries.Add(New DBDictionaryEntry(key, id))
             Return id
         End Function
-        Public Sub Remove(key As String)
-            Touch()
-            Entries.RemoveAt(IndexOf(key))
-        End Sub
         Friend Sub Rename(oldKey As String, newKey As String)
             Touch()
             Dim i = IndexOf(oldKey)
@@ -985,11 +966,6 @@ Namespace Teigha.DatabaseServices
         Friend Sub New(owner As BlockReference)
             pOwner = owner
         End Sub
-        Public ReadOnly Property Count As Integer
-            Get
-                Return pOwner.Attributes.Count
-            End Get
-        End Property
         Public Function AppendAttribute(attribute As AttributeReference) As ObjectId
             pOwner.Touch()
             Dim id = pOwner.Database.AddObject(attribute, pOwner)
@@ -1032,11 +1008,6 @@ Namespace Teigha.DatabaseServices
         Friend Sub New(items As List(Of DynamicBlockReferenceProperty))
             pItems = items
         End Sub
-        Public ReadOnly Property Count As Integer
-            Get
-                Return pItems.Count
-            End Get
-        End Property
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return pItems.GetEnumerator
         End Function

@@ -4,7 +4,6 @@ Namespace Teigha.Geometry
     <Serializable>
     Public Class Tolerance
         Public Property EqualPoint As Double = 0.0000000001
-        Public Property EqualVector As Double = 0.000000000001
         Public Shared ReadOnly Property [Global] As New Tolerance
     End Class
 
@@ -43,9 +42,6 @@ Namespace Teigha.Geometry
         End Property
         Public Function IsEqualTo(other As Point3d) As Boolean
             Return (Me - other).Length <= Tolerance.Global.EqualPoint
-        End Function
-        Public Function DistanceTo(other As Point3d) As Double
-            Return (Me - other).Length
         End Function
         Public Function Convert2d(plane As Plane) As Point2d
             Return New Point2d(X - plane.Origin.X, Y - plane.Origin.Y)
