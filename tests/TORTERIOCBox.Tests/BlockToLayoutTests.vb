@@ -11,6 +11,11 @@ Imports Sheet = TORTERIO.CBox.AcScriptObjects_CARPET_BlockToLayout.myLayout
 ''' (BlockToLayoutScene): R1 is 4000 x 2000 (80 x 40 at 1:50), M1 15000 x 10000, BIG 30000 x 20000.
 ''' </summary>
 Public Class BlockToLayoutTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        UI.Run(Sub() Windows.ForEach(Sub(f) f.Close()))
+    End Sub
 
     Private Shared Function Active() As Database
         Return Cad.DocumentManager.MdiActiveDocument.Database
@@ -201,6 +206,7 @@ Public Class BlockToLayoutTests
                    f.TB_DisplayName.Text = "FARBE"
                    f.TB_LayerFilter.Text = "CARPET_B"
                    f.Close()
+                   Settings.Default.Reload()
                    With Settings.Default
                        Assert.Equal((tpl, "FARBE", "CARPET_B"), (.BlockToLayout___LayoutTemplateDWG, .BlockToLayout___AttNameForDisplay, .BlockToLayout___LayerFilter))
                    End With

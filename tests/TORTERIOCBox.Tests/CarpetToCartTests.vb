@@ -134,6 +134,8 @@ Public Class CarpetToCartTests
                    Assert.Equal(file, W.TXT_ExportPath.Text)
                    u.Click(W.B_Export)
                    u.Click(W.B_Export)
+                   ' Thinner Velours: the replaced sheet holds the new grid.
+                   W.TXT_SheetPath.Text = D.Table({"Teppichart", "Dicke"}, {"Velours", 3}, {"Schlinge", 12})
                    W.Check_Overwrite.Checked = True
                    u.Click(W.B_Export)
                    Using p As New ExcelPackage(New IO.FileInfo(file))
@@ -141,7 +143,8 @@ Public Class CarpetToCartTests
                        Dim sheet = p.Workbook.Worksheets("TeppichWagen")
                        Assert.Equal(New Integer() {W.DGV_Result.Rows.Count + 1, W.DGV_Result.Columns.Count}, {sheet.Dimension.End.Row, sheet.Dimension.End.Column})
                        Assert.Equal({"Rollenlänge (m)", "Velours", "Summe: ", "P3"}, {sheet.Cells(1, 1).Value, sheet.Cells(2, 2).Value, sheet.Cells(4, 4).Value, sheet.Cells(5, 6).Value})
-                       Assert.Equal(D.Footprint(20, 8.5, 10) + D.Footprint(30, 12, 10), CDbl(sheet.Cells(4, 5).Value))
+                       Assert.Equal(D.Footprint(20, 3, 10) + D.Footprint(30, 12, 10), CDbl(sheet.Cells(4, 5).Value))
+                       Assert.Equal(D.Footprint(20, 8.5, 10) + D.Footprint(30, 12, 10), CDbl(p.Workbook.Worksheets("TeppichWagen(1)").Cells(4, 5).Value))
                    End Using
                End Sub)
     End Sub
@@ -201,11 +204,14 @@ Public Class CarpetToCartTests
     Public Sub C7_HatchButtonsMarkCarpetsOnNoCartAndOnSeveralCarts()
         UI.Run(Sub()
                    D.Start(Yard().Cart("4", 1, 60, "5").Line(1, 60, 10.5, 5))
+                   ' The marks follow their carpet's rotation: P4 and P5 (on no cart) turned by 1, P2 (on two carts) not.
+                   D.CarpetRef("P4").Rotation = 1
+                   D.CarpetRef("P5").Rotation = 1
                    Dim u As New User
                    u.Click(W.B_HatchReload)
                    u.Click(W.B_HatchReload)
-                   Assert.Equal(2, D.Entities(Of Hatch)("WARN_FEHLT").Count)
-                   Assert.Equal(1, D.Entities(Of Hatch)("WARN_DOPPELT").Count)
+                   Assert.Equal({1 + Math.PI / 4, 1 + Math.PI / 4}, D.Entities(Of Hatch)("WARN_FEHLT").Select(Function(h) h.PatternAngle))
+                   Assert.Equal({Math.PI / 4}, D.Entities(Of Hatch)("WARN_DOPPELT").Select(Function(h) h.PatternAngle))
                    u.Click(W.B_DeleteHatch)
                    Assert.Empty(D.Entities(Of Hatch)("WARN_FEHLT"))
                    Assert.Empty(D.Entities(Of Hatch)("WARN_DOPPELT"))
@@ -302,6 +308,7 @@ Public Class CarpetToCartTests
                    Dim u As New User
                    u.Click(W.B_Export)
                    W.Close()
+                   Global.TORTERIO.CBox.My.MySettings.Default.Reload()
                    u.Do(Sub() Call New AcScriptObjects_CARPET_CarpetToCart().Main(doc))
                    Assert.Equal({table, export}, {W.TXT_SheetPath.Text, W.TXT_ExportPath.Text})
                    Assert.Equal(5, W.DGV_Result.Rows.Count)
