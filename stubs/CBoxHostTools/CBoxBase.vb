@@ -19,17 +19,17 @@ Namespace TORTERIO.CBox
         Public MustOverride Function initAssembly(Path As String) As Boolean
         Public MustOverride Function executeFunction(AcadDoc As Document) As Boolean
 
-        ''' <summary>The current UI culture's two-letter language code in capitals, "DE" for German.</summary>
+        ''' <summary>The current UI culture's two-letter language code as the culture gives it, "de" for German.</summary>
         Public Shared ReadOnly Property LanguageCodeShort As String
             Get
-                Return Globalization.CultureInfo.CurrentUICulture.TwoLetterISOLanguageName.ToUpperInvariant
+                Return Globalization.CultureInfo.CurrentUICulture.TwoLetterISOLanguageName
             End Get
         End Property
 
         ''' <summary>Index into the per-language text arrays: 0 German, 1 English (every other language).</summary>
         Public Shared ReadOnly Property LanguageCodeAsInt As Integer
             Get
-                Return If(LanguageCodeShort.StartsWith("DE"), 0, 1)
+                Return If(LanguageCodeShort.ToUpper.StartsWith("DE"), 0, 1)
             End Get
         End Property
 
