@@ -63,10 +63,12 @@ Partial Friend Class F_CARPET_BlockToLayout
         End If
 
         ' Runs after the filter boxes are filled, so the block list uses the restored filters.
-        B_RefreshCurrent.PerformClick()
+        ' The handlers are called directly: PerformClick does nothing while the form is not yet
+        ' visible. The import clears the list that the text change and the lines above filled.
+        B_RefreshCurrent_Click(B_RefreshCurrent, EventArgs.Empty)
 
         If Not String.IsNullOrWhiteSpace(TB_LayoutsPath.Text) Then
-            B_ImportLayouts.PerformClick()
+            B_ImportLayouts_Click(B_ImportLayouts, EventArgs.Empty)
         Else
             LB_Layouts.Items.Clear()
         End If
@@ -134,9 +136,7 @@ Partial Friend Class F_CARPET_BlockToLayout
         pLayoutDict = Nothing
 
         If Not String.IsNullOrWhiteSpace(tPath) AndAlso My.Computer.FileSystem.FileExists(tPath) Then
-            ' EndsWith is case-sensitive here, so a path ending in ".DWG" takes the
-            ' wrong-file-type branch, while Form_Load compares in lower case.
-            If tPath.EndsWith(".dwg") Then
+            If tPath.ToLower.EndsWith(".dwg") Then
                 LB_Layouts.Items.Clear()
                 Dim tLayoutDict As Dictionary(Of String, AcScriptObjects_CARPET_BlockToLayout.myLayout) = importLayouts(tPath)
                 If tLayoutDict IsNot Nothing Then
@@ -409,7 +409,7 @@ Partial Friend Class F_CARPET_BlockToLayout
 
         If Not String.IsNullOrWhiteSpace(TB_LayoutsPath.Text) Then
             If My.Computer.FileSystem.FileExists(TB_LayoutsPath.Text) Then
-                tPath = TB_LayoutsPath.Text
+                tPath = IO.Path.GetDirectoryName(TB_LayoutsPath.Text)
             End If
         End If
 
@@ -429,7 +429,7 @@ Partial Friend Class F_CARPET_BlockToLayout
 
             pLayoutDict = Nothing
 
-            If tPathCheck.EndsWith(".dwg") Then
+            If tPathCheck.ToLower.EndsWith(".dwg") Then
                 LB_Layouts.Items.Clear()
                 Dim tLayoutDict As Dictionary(Of String, AcScriptObjects_CARPET_BlockToLayout.myLayout) = importLayouts(tPathCheck)
                 If tLayoutDict IsNot Nothing Then
@@ -538,9 +538,14 @@ Partial Friend Class F_CARPET_BlockToLayout
         ' False, True creates an empty database without default objects and without a document,
         ' ready for ReadDwgFile.
         Dim importDB As New Database(False, True)
-        importDB.ReadDwgFile(Path, IO.FileShare.Read, False, "")
-        ' CloseInput(True) loads everything into memory and releases the file.
-        importDB.CloseInput(True)
+        Try
+            importDB.ReadDwgFile(Path, IO.FileShare.Read, False, "")
+            ' CloseInput(True) loads everything into memory and releases the file.
+            importDB.CloseInput(True)
+        Catch
+            importDB.Dispose()
+            Throw
+        End Try
 
         Return importDB
     End Function
@@ -568,10 +573,10 @@ Partial Friend Class F_CARPET_BlockToLayout
                     Dim tLayoutValid As Boolean = True
                     Dim tFrozenLayers As List(Of String)
                     Dim tSelVPArea As Double = 0
-                    Dim tSelVPwidth As Double
-                    Dim tSelVPheight As Double
-                    Dim tSelVPScale As Double
-                    Dim tSelVPID As ObjectId
+                    Dim tSelVPwidth As Double = 0
+                    Dim tSelVPheight As Double = 0
+                    Dim tSelVPScale As Double = 0
+                    Dim tSelVPID As ObjectId = ObjectId.Null
                     Dim tPaperWidth As Double = tLayout.PlotPaperSize.X
                     Dim tPaperHeight As Double = tLayout.PlotPaperSize.Y
                     ' This is the paper area, e.g. 297 x 210 gives 62370. It is the upper bound
@@ -628,13 +633,14 @@ Partial Friend Class F_CARPET_BlockToLayout
                         End If
                     Next
                     ' Example: on a 297 x 210 sheet, a viewport 300 wide marks the layout invalid,
-                    ' and fitsOnPaper never picks invalid layouts.
-                    If tSelVPArea > tPaperRelation OrElse tSelVPheight > tPaperHeight OrElse tSelVPwidth > tPaperWidth Then
+                    ' and fitsOnPaper never picks invalid layouts. So does a layout without a
+                    ' viewport of its own, which has no frozen layers either.
+                    If tSelVPID.IsNull OrElse tSelVPArea > tPaperRelation OrElse tSelVPheight > tPaperHeight OrElse tSelVPwidth > tPaperWidth Then
                         tLayoutValid = False
                     End If
 
                     'get all frozen layers from active viewport in selected layout
-                    tFrozenLayers = getFrozenLayers(tDBTrans, tSelVPID)
+                    tFrozenLayers = If(tSelVPID.IsNull, New List(Of String), getFrozenLayers(tDBTrans, tSelVPID))
                     tMyLayoutClass = New AcScriptObjects_CARPET_BlockToLayout.myLayout(tLayoutName, tSelVPheight, tSelVPwidth, tPaperHeight, tPaperWidth, tSelVPScale, tLayoutValid, tplotprintscale, tPaperUnit, tFrozenLayers)
                     tLayoutList.Add(tLayoutName, tMyLayoutClass)
                 End If
@@ -998,6 +1004,9 @@ Partial Friend Class F_CARPET_BlockToLayout
                 MessageAdd2("Error creating layout: " & ex.Message, Nothing, MsgTypes.All, False, Nothing)
             End If
         Finally
+            ' A failure while the template was the working database leaves it set; the drawing
+            ' takes its place again before the template is disposed.
+            If HostApplicationServices.WorkingDatabase Is tDBSub Then HostApplicationServices.WorkingDatabase = AcadDoc.Database
             ' Restored only when it was read successfully and differs from the current value.
             If tVPVariableCurVal >= 0 Then
                 If Not tVPVariableCurVal = CInt(Application.GetSystemVariable(tVPvariablename)) Then

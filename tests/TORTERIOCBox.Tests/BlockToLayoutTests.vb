@@ -67,7 +67,7 @@ Public Class BlockToLayoutTests
         German(Sub()
                    Dim f = Window(OpenDrawing(Drawing()))
                    Assert.Empty(f.LB_Layouts.Items)
-                   Dim tpl = Template()
+                   Dim tpl = Template("VORLAGE.DWG")
                    f.TB_LayoutsPath.Text = tpl
                    Assert.Equal({"A4", "A3", "A2"}, Items(f.LB_Layouts))
                    Dim db As New Database(False, True)
@@ -78,7 +78,7 @@ Public Class BlockToLayoutTests
                    Assert.Equal({"A4", "A3", "A2", "A5"}, Items(f.LB_Layouts))
                    Dim other As New Database(True, False)
                    Sheet(other, "Quer", 420, 297, VP(other, 400, 250, 0.05))
-                   Dim otherPath = Save(other, "quer.dwg")
+                   Dim otherPath = Save(other, "QUER.DWG")
                    WhenDialog(Sub(dlg)
                                   dlg.Controls.OfType(Of ComboBox).Single(Function(c) c.GetType Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = otherPath
                                   CType(dlg.AcceptButton, Button).PerformClick()
@@ -86,6 +86,7 @@ Public Class BlockToLayoutTests
                    f.B_FileBrowser.PerformClick()
                    Assert.Equal(otherPath, f.TB_LayoutsPath.Text)
                    Assert.Equal({"Quer"}, Items(f.LB_Layouts))
+                   Assert.Equal(420.0, Shown(f, "Quer").PaperWidth)
                End Sub)
     End Sub
 
@@ -243,18 +244,20 @@ Public Class BlockToLayoutTests
                End Sub)
     End Sub
 
-    ''' <summary>readLayouts: the largest viewport inside the paper is the layout's; one outside the paper taken first makes it invalid.</summary>
+    ''' <summary>readLayouts: the largest viewport inside the paper is the layout's; one outside the paper taken first makes it invalid, and so does none at all.</summary>
     <Fact>
     Public Sub ReadLayoutsTakesTheLargestViewportInsideThePaperAndJudgesValidity()
         German(Sub()
                    Dim tpl As New Database(True, False)
+                   Sheet(tpl, "OHNE", 420, 297)
                    Sheet(tpl, "KLEIN_GROSS", 420, 297, VP(tpl, 100, 50, 0.1), VP(tpl, 200, 100, 0.05, "MASS"))
                    Sheet(tpl, "GROSS_KLEIN", 420, 297, VP(tpl, 200, 100, 0.05, "MASS"), VP(tpl, 100, 50, 0.1))
                    Sheet(tpl, "DANACH_AUSSEN", 420, 297, VP(tpl, 200, 100, 0.05, "MASS"), VP(tpl, 500, 300, 0.1))
                    Sheet(tpl, "ZUERST_AUSSEN", 420, 297, VP(tpl, 500, 300, 0.1, "TEXT"), VP(tpl, 200, 100, 0.05))
+                   Sheet(tpl, "DANACH_OHNE", 420, 297)
                    Dim f = Window(OpenDrawing(Drawing()), Save(tpl, "viewports.dwg"))
-                   Dim read = Items(f.LB_Layouts).Select(Function(n) Shown(f, n)).Select(Function(l) (l.Width, l.VPScale, l.Frozen.Single, l.Valid))
-                   Assert.Equal({(200.0, 0.05, "MASS", True), (200.0, 0.05, "MASS", True), (200.0, 0.05, "MASS", True), (500.0, 0.1, "TEXT", False)}, read)
+                   Dim read = Items(f.LB_Layouts).Select(Function(n) Shown(f, n)).Select(Function(l) (l.Width, l.VPScale, l.Frozen.SingleOrDefault, l.Valid))
+                   Assert.Equal({(0.0, 0.0, Nothing, False), (200.0, 0.05, "MASS", True), (200.0, 0.05, "MASS", True), (200.0, 0.05, "MASS", True), (500.0, 0.1, "TEXT", False), (0.0, 0.0, Nothing, False)}, read)
                End Sub)
     End Sub
 
@@ -296,7 +299,7 @@ Public Class BlockToLayoutTests
                End Sub)
     End Sub
 
-    ''' <summary>Creating without a selection, for a block erased since the list was made, and without layouts: reported, nothing made.</summary>
+    ''' <summary>Creating without a selection, for a block erased since the list was made, from a template layout gone from the file, and without layouts: reported, nothing made, the drawing still the one worked on.</summary>
     <Fact>
     Public Sub CreatingReportsWhatIsMissingOrFailedAndRestoresCreateViewports()
         German(Sub()
@@ -307,6 +310,18 @@ Public Class BlockToLayoutTests
                    Assert.Contains("Fehler beim Erstellen des Layouts 'R1'", Said(Sub() f.B_CreateLayout.PerformClick()))
                    Assert.Equal({"Model", "Blatt1"}, LayoutNames(Active))
                    Assert.Equal(1, CInt(Cad.GetSystemVariable("CREATEVIEWPORTS")))
+                   f.LB_Blocks.SelectedItem = "M1"
+                   f.B_CreateLayout.PerformClick()
+                   Dim tpl As New Database(True, False)
+                   Sheet(tpl, "A4", 297, 210)
+                   Save(tpl, "vorlage.dwg")
+                   f.LB_Blocks.SelectedItem = "R1#001"
+                   f.LB_Layouts.SelectedItem = "A3"
+                   Assert.Contains("Fehler beim Erstellen des Layouts 'R1#001'", Said(Sub() f.B_CreateLayout.PerformClick()))
+                   f.LB_Blocks.SelectedItem = "M1"
+                   f.B_Zoom.PerformClick()
+                   f.B_JumpToLayout.PerformClick()
+                   Assert.Equal("M1", LayoutManager.Current.CurrentLayout)
                    f.TB_LayoutsPath.Text = ""
                    Assert.Contains("Keine Blöcke oder Layouts gefunden", Said(Sub() f.B_CreateAllLayouts.PerformClick()))
                End Sub)
