@@ -265,6 +265,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                 If carJ.IsValid AndAlso Not carJ.IsErased Then
                     carpetBlockRef = TryCast(TrAct.GetObject(carJ, OpenMode.ForRead), BlockReference)
                     pos = carpetBlockRef.Position()
+                    coreDiam = "" : area = "" : id = ""
                     carpetObj = carJ
                     Dim attsReh As AttributeCollection = carpetBlockRef.AttributeCollection
                     For Each attJ As ObjectId In attsReh
@@ -731,7 +732,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
                                 If String.IsNullOrWhiteSpace(newCarpet.Pos) = False Then
                                     ' A second carpet with the same position makes Add throw. The
-                                    ' handler below swallows it, so the first carpet with that
+                                    ' handler below reports it, and the first carpet with that
                                     ' position stays.
                                     ret.Add(newCarpet.Pos, newCarpet)
                                 Else
@@ -739,6 +740,11 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                                 End If
                             Catch ex As Exception
                                 Dim cNaming As String = TORTERIOAcTools.getBlockName(TrAct, carpObj, True)
+                                If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
+                                    TORTERIOMessaging.MessageAdd2("Fehler beim Auslesen von Teppichblock '" & cNaming & "' (" & attPos & "): " & ex.Message)
+                                Else
+                                    TORTERIOMessaging.MessageAdd2("Error reading carpet block '" & cNaming & "' (" & attPos & "): " & ex.Message)
+                                End If
                             End Try
                         End If
 
@@ -1582,10 +1588,11 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                             Dim initialID As Integer = nextID
                             Dim numberVerts As Integer = poly.NumberOfVertices()
                             ' Item1 is the cart whose insertion point matches the line's start
-                            ' point within the global point tolerance.
-                            Dim startCart As myCart = assignCart(cartLayerName, Form, poly.StartPoint, tr1).Item1
+                            ' point within the global point tolerance, Nothing when no cart does;
+                            ' such a line is left out.
+                            Dim startCart As myCart = assignCart(cartLayerName, Form, poly.StartPoint, tr1)?.Item1
 
-                            If startCart.ObjID.IsValid AndAlso startCart.ObjID.IsErased = False Then
+                            If startCart IsNot Nothing AndAlso startCart.ObjID.IsValid AndAlso startCart.ObjID.IsErased = False Then
                                 ' Cart IDs must be whole numbers. A non-numeric ID makes
                                 ' Integer.Parse throw, which ends the whole refresh in the outer
                                 ' handler.
@@ -1595,6 +1602,8 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                             End If
 
                             cartLine = New myLine(initialID, lineLj, numberVerts, startCart)
+                        Else
+                            Continue For
                         End If
 
                         ' Each cart ID keeps one line; a second line with the same ID is reported
@@ -1606,8 +1615,8 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                         End If
 
                     End If
-                    ' nextID counts every selected object, so a line's Index is its place in the
-                    ' selection, not among the accepted lines.
+                    ' nextID counts the selected objects not skipped above, so a line's Index is
+                    ' its place among them, not among the accepted lines.
                     nextID += 1
                 Next
             End If
@@ -1687,7 +1696,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                         ' is seeded from the first line's off-line list and then cut down to the
                         ' keys that are also off each later line. Example: carpets A, B, C, with A
                         ' on cart 1 and B on cart 2, leave {B, C} and then {C}.
-                        If carpletsOnLines.Count = 0 Then
+                        If cycindex = 1 Then
                             carpletsOnLines = carpList2
                         End If
                         Dim possKeysToDel As New List(Of KeyValuePair(Of String, myCarpet))
@@ -2144,10 +2153,11 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
         Dim ret As Boolean = True
         Dim sheetname As String = pSheetName
         Dim xlFile As New FileInfo(Path)
+        Dim p As ExcelPackage = Nothing
 
         Try
             Dim wshToDel As ExcelWorksheet = Nothing
-            Dim p As ExcelPackage = New ExcelPackage(xlFile)
+            p = New ExcelPackage(xlFile)
 
             ' see if there is a worksheet with the given name
             For Each sheet As ExcelWorksheet In p.Workbook.Worksheets
@@ -2205,12 +2215,14 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
             Next
             p.Save()
         Catch ex As Exception
+            ret = False
             If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
                 TORTERIOMessaging.MessageAdd2("Unbekannter Export Fehler: " & ex.Message)
             Else
                 TORTERIOMessaging.MessageAdd2("Unknown export error: " & ex.Message)
             End If
         Finally
+            If p IsNot Nothing Then p.Dispose()
         End Try
         Return ret
     End Function

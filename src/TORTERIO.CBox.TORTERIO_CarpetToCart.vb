@@ -336,7 +336,7 @@ Friend Class F_CARPET_CarpetToCart
                 If tmpInd_list.Count > 0 Then
                     ' Changing the selection raises SelectedIndexChanged, which recolours the grid
                     ' while MultiSelect is still on.
-                    Me.LSTV_Carpets.Items(0).Selected = True
+                    Me.LSTV_Carpets.Items(tmpInd_list(0)).Selected = True
                     Me.LSTV_Carpets.EnsureVisible(tmpInd_list(0))
                 End If
             Catch ex As Exception

@@ -73,8 +73,8 @@ Public Class CarpetToCartTests
     <Fact>
     Public Sub C1_MainReadsCartsLinesAndCarpetsAndWritesTheCartAttributes()
         UI.Run(Sub()
-                   ' Cart 4's line also reaches P2; a second cart with ID 2 has a line to P4.
-                   Dim u = D.Start(Yard().Cart("4", 1, 60, "5").Line(1, 60, 10.5, 5).Cart("2", 1, 80, "5").Line(1, 80, 10.5, 30))
+                   ' Cart 4's line also reaches P2; a second cart with ID 2 has a line to P4; a line starts on no cart.
+                   Dim u = D.Start(Yard().Cart("4", 1, 60, "5").Line(1, 60, 10.5, 5).Cart("2", 1, 80, "5").Line(1, 80, 10.5, 30).Line(30, 30, 40, 30))
                    Assert.Equal({"1", "2", "4", "3 (leer)"}, Lines)
                    Dim list = Carpets()
                    Assert.Equal({"P1", "P2", "P3", "P4", "P5"}, list.Keys)
@@ -379,6 +379,16 @@ Public Class CarpetToCartTests
                    Assert.Equal({Color.Empty, Color.Red, Color.Red, Color.Empty}, {"A", "B", "C", "D"}.Select(Function(p) Row(p).DefaultCellStyle.ForeColor))
                    Assert.Equal({Color.Red, Color.Empty}, Sums.Select(Function(r) r.DefaultCellStyle.ForeColor))
                    Assert.Equal(p1, CDbl(Sums(1).Cells(4).Value))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CarpetsOffEveryLineAreNoneWhenEachIsOnALine()
+        UI.Run(Sub()
+                   ' Cart 1's line holds A; cart 2's line, read after it, only an empty vertex.
+                   D.Start(New D().Cart("1", 1, 0, "9").Cart("2", 1, 20, "9").Carpet("A", 10, 0, "Velours", "5").Line(1, 0, 10.5, 0).Line(1, 20, 20, 20))
+                   Assert.Equal({"1", "2"}, Lines)
+                   Assert.Empty(W.tOffLineCarpetList)
                End Sub)
     End Sub
 
