@@ -39,7 +39,6 @@ Friend Class F_CARPET_CarpetToCart
         ' The grid edits this settings object directly, so a changed CartLine_Layername is read by
         ' the next button click.
         PG_Settings.SelectedObject = AppSettings.getSharedInstance
-        Dim execPath As String = My.Computer.FileSystem.CombinePath(My.Application.Info.DirectoryPath, "..\")
 
         Dim baseValuesFullFileName As String = My.Settings.CarpetToCart___ExcelBaseValuesFullFileName
         Dim exportFullFileName As String = My.Settings.CarpetToCart___ExcelExportFullFileName
@@ -76,7 +75,7 @@ Friend Class F_CARPET_CarpetToCart
         My.Settings.Save()
     End Sub
 
-    Private Sub B_FileBrowser_Click(sender As Object, e As EventArgs) Handles B_BrowseImport.Click
+    Private Sub B_BrowseImport_Click(sender As Object, e As EventArgs) Handles B_BrowseImport.Click
 
         Dim startMsgID As Long = TORTERIOMessaging.MessagesLastID()
 
@@ -104,7 +103,6 @@ Friend Class F_CARPET_CarpetToCart
             If tmpRefData IsNot Nothing Then
                 ' Setting the text triggers TXT_SheetPath_TextChanged and with it a full reload.
                 TXT_SheetPath.Text = openFileBrowser.FileName
-                Dim tmpStr As String = TXT_SheetPath.Text
             End If
 
         End If
@@ -254,12 +252,12 @@ Friend Class F_CARPET_CarpetToCart
 
     Private Sub B_Export_Click(sender As Object, e As EventArgs) Handles B_Export.Click
         Dim startMsgID As Long = TORTERIOMessaging.MessagesLastID()
-        Dim also_Overwrite As Boolean = Me.Check_Overwrite.Checked
+        Dim overwrite As Boolean = Me.Check_Overwrite.Checked
         ' Only names ending in .xlsx, in any letter case, are exported. Other names only add a
         ' message, without a message box.
         If Not String.IsNullOrWhiteSpace(TXT_ExportPath.Text) AndAlso
             TXT_ExportPath.Text.ToUpper.EndsWith(".XLSX") Then
-            exportDGV(TXT_ExportPath.Text, DGV_Result, also_Overwrite)
+            exportDGV(TXT_ExportPath.Text, DGV_Result, overwrite)
         Else
             If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
                 TORTERIOMessaging.MessageAdd2("Kein Exportdateiname angegeben (oder ungültiger Name, mit von Typ '.XLSX' sein). Funktion abgebrochen")
@@ -281,16 +279,15 @@ Friend Class F_CARPET_CarpetToCart
             End If
         End If
 
-        Dim openFileBrowser As New SaveFileDialog() With {
+        Dim saveFileBrowser As New SaveFileDialog() With {
             .Filter = "Excel File|*.xlsx",
             .FilterIndex = 1,
             .InitialDirectory = initDir
         }
 
-        If openFileBrowser.ShowDialog() = Windows.Forms.DialogResult.OK Then
+        If saveFileBrowser.ShowDialog() = Windows.Forms.DialogResult.OK Then
             ' This only sets the path. Exporting happens through B_Export.
-            Me.TXT_ExportPath.Text = openFileBrowser.FileName
-            Dim tmpStr As String = Me.TXT_ExportPath.Text
+            Me.TXT_ExportPath.Text = saveFileBrowser.FileName
         End If
 
     End Sub
@@ -462,15 +459,11 @@ Friend Class F_CARPET_CarpetToCart
         TORTERIOAcConn.AcSendCommand("_REGEN" & vbCr)
     End Sub
 
-    ''' <summary>
-    ''' Handles the other checkbox's event than its name says; both handlers only call
-    ''' reloadCarpetList, so either wiring gives the same result.
-    ''' </summary>
-    Private Sub CHK_CarpInCart_CheckedChanged(sender As Object, e As EventArgs) Handles CHK_CarpNotInCart.CheckedChanged
+    Private Sub CHK_CarpNotInCart_CheckedChanged(sender As Object, e As EventArgs) Handles CHK_CarpNotInCart.CheckedChanged
         reloadCarpetList()
     End Sub
 
-    Private Sub CHK_CarpNotInCart_CheckedChanged(sender As Object, e As EventArgs) Handles CHK_CarpInCart.CheckedChanged
+    Private Sub CHK_CarpInCart_CheckedChanged(sender As Object, e As EventArgs) Handles CHK_CarpInCart.CheckedChanged
         reloadCarpetList()
     End Sub
 
