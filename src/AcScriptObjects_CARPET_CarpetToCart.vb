@@ -26,7 +26,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
     Private Const pRadius As Double = 1.0
     Private Const pSheetName As String = "TeppichWagen"
     ''' <summary>
-    ''' The 10/7 factor in zoomToObject is the reciprocal of this value.
+    ''' Share of the view's width and height that zoomToObject gives the object.
     ''' </summary>
     Private Const pZoomConst As Double = 0.7
 #End Region
@@ -164,7 +164,6 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
         Dim ret As Boolean = True
         Dim db As Database = AcadDoc.Database
         Dim trACT As Transaction = Nothing
-        Dim sourceBTRid As ObjectId = db.BlockTableId
         Dim selLine As SelectionSet = selectLine(AcadDoc, False)
 
         Try
@@ -242,33 +241,32 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
         Dim startPtCart As myCart = Nothing
         Dim otherCarts As New SortedList(Of String, myCart)
         Dim selCart As PromptSelectionResult = Nothing
-        Dim carpetsFilter As String = AppSettings.getSharedInstance.CartLayername
         Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
 
         Dim fSelection As TypedValue() = New TypedValue(2) {}
         ' The layout name "Model" limits the selection to model space.
-        fSelection(0) = New TypedValue(CInt(DxfCode.LayoutName), "Model")
-        fSelection(1) = New TypedValue(CInt(DxfCode.Start), "INSERT")
-        fSelection(2) = New TypedValue(CInt(DxfCode.LayerName), CartLayer)
+        fSelection(0) = New TypedValue(DxfCode.LayoutName, "Model")
+        fSelection(1) = New TypedValue(DxfCode.Start, "INSERT")
+        fSelection(2) = New TypedValue(DxfCode.LayerName, CartLayer)
         Dim selfilter As New SelectionFilter(fSelection)
         selCart = acDoc.Editor.SelectAll(selfilter)
 
-        Dim carpetBlockRef As BlockReference = Nothing
-        Dim carpetObj As ObjectId = Nothing
+        Dim cartBlockRef As BlockReference = Nothing
+        Dim cartObj As ObjectId = Nothing
         Dim coreDiam As String = ""
         Dim area As String = ""
         Dim id As String = ""
         Dim pos As Point3d = Nothing
 
         If selCart.Status = PromptStatus.OK Then
-            For Each carJ As ObjectId In selCart.Value.GetObjectIds
-                If carJ.IsValid AndAlso Not carJ.IsErased Then
-                    carpetBlockRef = TryCast(TrAct.GetObject(carJ, OpenMode.ForRead), BlockReference)
-                    pos = carpetBlockRef.Position()
+            For Each cartJ As ObjectId In selCart.Value.GetObjectIds
+                If cartJ.IsValid AndAlso Not cartJ.IsErased Then
+                    cartBlockRef = TryCast(TrAct.GetObject(cartJ, OpenMode.ForRead), BlockReference)
+                    pos = cartBlockRef.Position()
                     coreDiam = "" : area = "" : id = ""
-                    carpetObj = carJ
-                    Dim attsReh As AttributeCollection = carpetBlockRef.AttributeCollection
-                    For Each attJ As ObjectId In attsReh
+                    cartObj = cartJ
+                    Dim cartAtts As AttributeCollection = cartBlockRef.AttributeCollection
+                    For Each attJ As ObjectId In cartAtts
                         If attJ.IsValid AndAlso Not attJ.IsErased Then
                             Dim attRef As AttributeReference = TrAct.GetObject(attJ, OpenMode.ForRead)
 
@@ -285,12 +283,12 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                         End If
                     Next
 
-                    If (StartPt - carpetBlockRef.Position()).Length <= Teigha.Geometry.Tolerance.Global.EqualPoint Then
-                        startPtCart = New myCart(coreDiam, area, id, carpetObj, pos)
+                    If (StartPt - cartBlockRef.Position()).Length <= Teigha.Geometry.Tolerance.Global.EqualPoint Then
+                        startPtCart = New myCart(coreDiam, area, id, cartObj, pos)
                     Else
                         ' For a repeated cart ID only the first cart is kept.
                         If Not otherCarts.ContainsKey(id) Then
-                            otherCarts.Add(id, New myCart(coreDiam, area, id, carpetObj, pos))
+                            otherCarts.Add(id, New myCart(coreDiam, area, id, cartObj, pos))
                         End If
                     End If
                 End If
@@ -352,15 +350,12 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
         Try
             Dim poly As Polyline = TrAct.GetObject(Line.ObjID, OpenMode.ForRead)
-            Dim numVertsOfLine As Integer = poly.NumberOfVertices
+            Dim matchedCarpets As New List(Of Teigha.DatabaseServices.ObjectId)
+            Dim indNonInts As Integer = 0
 
-            Dim allPositionList As New List(Of Teigha.DatabaseServices.ObjectId)
-            Dim intersects As New List(Of Teigha.DatabaseServices.ObjectId)
-            Dim indInteris As Integer = 0
-
-            Dim allLinesMidPoints As New SortedList(Of Integer, Teigha.Geometry.Point3d)
+            Dim lineVertices As New SortedList(Of Integer, Teigha.Geometry.Point3d)
             For i As Integer = 0 To poly.NumberOfVertices - 1
-                allLinesMidPoints.Add(i, poly.GetPoint3dAt(i))
+                lineVertices.Add(i, poly.GetPoint3dAt(i))
             Next
 
 
@@ -369,15 +364,15 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
                 ' Once every vertex has a carpet, later carpets skip the vertex search and go
                 ' straight to the non-intersect list.
-                If allPositionList.Count <> allLinesMidPoints.Count Then
-                    For Each pt As KeyValuePair(Of Integer, Point3d) In allLinesMidPoints
-                        Dim carpetmidPt As Point3d = getRollStart(TrAct, carpObj)
+                If matchedCarpets.Count <> lineVertices.Count Then
+                    For Each pt As KeyValuePair(Of Integer, Point3d) In lineVertices
+                        Dim rollStartPt As Point3d = getRollStart(TrAct, carpObj)
                         ' This is an exact point match with the default tolerance. A carpet counts
                         ' only when a vertex sits on its roll start, as drawNewLine and
                         ' rotateCarpet place them.
-                        If pt.Value.IsEqualTo(carpetmidPt) Then
+                        If pt.Value.IsEqualTo(rollStartPt) Then
                             If Not retInts.ContainsKey(pt.Key) Then 'add only if no vert for this key exists
-                                allPositionList.Add(carpObj.ObjectId)
+                                matchedCarpets.Add(carpObj.ObjectId)
                                 retInts.Add(pt.Key, New myPtObjPair(carpObj.Position, carpObj.ObjectId))
                             End If
                             Exit For
@@ -388,10 +383,9 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
                 ' Carpets not matched above count as off this line. That includes a second carpet
                 ' on a vertex that is already taken.
-                If allPositionList.Contains(carpObj.ObjectId) = False Then
-                    intersects.Add(carpObj.ObjectId)
-                    retNonInts.Add(indInteris, New myPtObjPair(carpObj.Position, carpObj.ObjectId))
-                    indInteris += 1
+                If matchedCarpets.Contains(carpObj.ObjectId) = False Then
+                    retNonInts.Add(indNonInts, New myPtObjPair(carpObj.Position, carpObj.ObjectId))
+                    indNonInts += 1
                 End If
             Next
 
@@ -558,38 +552,34 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
             Dim cartArea As Double = Val(Line.Value.Cart.Area.Replace(",", "."))
             Dim rowInd As Integer = .Rows.Count
 
-            For Each vals As myCarpet In CarpList.Values
+            For Each carp As myCarpet In CarpList.Values
                 rowCount += 1
-                Dim cartBez As Integer = vals.Cart
-                Dim name As String = vals.Name
-                Dim length As Double = vals.Length
-                Dim position As String = vals.Pos
+                Dim name As String = carp.Name
+                Dim length As Double = carp.Length
 
                 If length > 0 Then
-                    ' coreDiam holds the carpet thickness from the reference table here; it is
-                    ' passed as the Thickness argument.
-                    Dim coreDiam As Double = Val(vals.Thickness.Replace(",", "."))
-                    Dim diam As Double = carpetDiameter(length, cartCoreDiam, coreDiam)
+                    Dim thickness As Double = Val(carp.Thickness.Replace(",", "."))
+                    Dim diam As Double = carpetDiameter(length, cartCoreDiam, thickness)
                     ' A roll takes up a square of diameter by diameter on the cart, so its
                     ' footprint is diam². Example: a 0.515 m roll uses 0.265 m².
                     Dim area As Double = Math.Round(diam ^ 2, 3)
                     sum += area
-                    Dim vals2 As New List(Of Object)
-                    vals2.Add(length.ToString("0.00"))
-                    vals2.Add(name)
-                    vals2.Add(cartCoreDiam.ToString("0.00"))
-                    vals2.Add(diam.ToString("0#.00"))
-                    vals2.Add(area)
+                    Dim rowValues As New List(Of Object)
+                    rowValues.Add(length.ToString("0.00"))
+                    rowValues.Add(name)
+                    rowValues.Add(cartCoreDiam.ToString("0.00"))
+                    rowValues.Add(diam.ToString("0#.00"))
+                    rowValues.Add(area)
 
                     ' Each block attribute gets its own column the first time its tag appears. Its
                     ' value is appended after the five fixed values.
-                    For Each attJ As KeyValuePair(Of String, String) In vals.Attributes
+                    For Each attJ As KeyValuePair(Of String, String) In carp.Attributes
                         If Not .Columns.Contains(attJ.Key) Then
                             .Columns.Add(attJ.Key, attJ.Key)
                         End If
-                        vals2.Add(attJ.Value)
+                        rowValues.Add(attJ.Value)
                     Next
-                    Dim row As Object() = vals2.ToArray
+                    Dim row As Object() = rowValues.ToArray
 
                     ' The sum only grows, so once it passes the cart area, every following row of
                     ' this cart is drawn red as well.
@@ -663,11 +653,10 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                 For Each carpJObjPair As KeyValuePair(Of Integer, myPtObjPair) In Objects
                     Dim objId As ObjectId = carpJObjPair.Value.ObjID
                     If objId.IsValid Then
-                        Dim objPaarung As ObjectId = carpJObjPair.Value.ObjID
                         Dim position As Point3d = carpJObjPair.Value.Position
                         Dim index As Integer = carpJObjPair.Key
                         ' Opened for write because the cart attributes may be written below.
-                        carpObj = TryCast(TrAct.GetObject(objPaarung, OpenMode.ForWrite), BlockReference)
+                        carpObj = TryCast(TrAct.GetObject(objId, OpenMode.ForWrite), BlockReference)
 
                         Dim carpAtts As AttributeCollection = carpObj.AttributeCollection
                         Dim attName As String = ""
@@ -719,7 +708,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                                                               attCore,
                                                               attThick,
                                                               index,
-                                                              objPaarung,
+                                                              objId,
                                                               CartNumber,
                                                               carpJObjPair.Key, attsDict)
 
@@ -739,11 +728,11 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                                     ret.Add(newCarpet.Index.ToString, newCarpet)
                                 End If
                             Catch ex As Exception
-                                Dim cNaming As String = TORTERIOAcTools.getBlockName(TrAct, carpObj, True)
+                                Dim blockName As String = TORTERIOAcTools.getBlockName(TrAct, carpObj, True)
                                 If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
-                                    TORTERIOMessaging.MessageAdd2("Fehler beim Auslesen von Teppichblock '" & cNaming & "' (" & attPos & "): " & ex.Message)
+                                    TORTERIOMessaging.MessageAdd2("Fehler beim Auslesen von Teppichblock '" & blockName & "' (" & attPos & "): " & ex.Message)
                                 Else
-                                    TORTERIOMessaging.MessageAdd2("Error reading carpet block '" & cNaming & "' (" & attPos & "): " & ex.Message)
+                                    TORTERIOMessaging.MessageAdd2("Error reading carpet block '" & blockName & "' (" & attPos & "): " & ex.Message)
                                 End If
                             End Try
                         End If
@@ -800,11 +789,9 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
             ' is erased first, so repeated calls don't stack markers.
             If Not acLyrTbl.Has(pPntLayerName) Then
 
-                Dim acLyrTblRec1 As New LayerTableRecord
-
-                acLyrTblRec1.Color = Teigha.Colors.Color.FromColorIndex(ColorMethod.ByAci, 1) 'rot
-                acLyrTblRec1.Name = pPntLayerName
-                acLyrTblRec = acLyrTblRec1
+                acLyrTblRec = New LayerTableRecord
+                acLyrTblRec.Color = Teigha.Colors.Color.FromColorIndex(ColorMethod.ByAci, 1) 'rot
+                acLyrTblRec.Name = pPntLayerName
 
                 acLyrTbl.UpgradeOpen()
                 acLyrTbl.Add(acLyrTblRec)
@@ -1007,8 +994,8 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                                         ' diameter squared and rounded to three places. With the
                                         ' cart's core and the same table, the running total here
                                         ' therefore matches the grid's sum for the same carpets.
-                                        Dim dInDR As Double = Math.Round(carpetDiameter(carpLen, carpCoreDiam, carpThick) ^ 2, 3)
-                                        areaTotal += dInDR
+                                        Dim carpArea As Double = Math.Round(carpetDiameter(carpLen, carpCoreDiam, carpThick) ^ 2, 3)
+                                        areaTotal += carpArea
 
                                         ' Here a carpet is refused as soon as the total reaches
                                         ' the cart area exactly, while the grid marks only a sum
@@ -1019,9 +1006,9 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                                             drawLine.RemoveVertexAt(drawLine.NumberOfVertices - 1)
                                             carpList.Remove(carpet)
                                             drawLine.Draw()
-                                            areaTotal -= dInDR
+                                            areaTotal -= carpArea
                                             Dim cartAreaLeft As Double = cartArea - areaTotal
-                                            acDoc.Editor.WriteMessage(vbLf & "Teppich passt nicht mehr auf Wagen. " & Format(cartAreaLeft, formatString) & " Frei, Teppich: " & Format(dInDR, formatString))
+                                            acDoc.Editor.WriteMessage(vbLf & "Teppich passt nicht mehr auf Wagen. " & Format(cartAreaLeft, formatString) & " Frei, Teppich: " & Format(carpArea, formatString))
                                         End If
 
                                         acDoc.Editor.WriteMessage(vbLf & "Kumulierte Fläche: " & Format(areaTotal, formatString))
@@ -1115,13 +1102,10 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
     Private Shared Function getRollStart(ByRef TrAct As Transaction, ByRef Carpet As BlockReference) As Point3d
         Dim ret As Point3d = Point3d.Origin
 
-        Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
-
         Dim attCollection As AttributeCollection = Carpet.AttributeCollection
 
         Dim carpetBdef As BlockTableRecord = TORTERIOAcTools.getBlockDef(TrAct, Carpet, OpenMode.ForRead, True)
         Dim rollStartPt As Point3d = Point3d.Origin
-        Dim ptcarp As DBObject
         Dim attRollStartPt As AttributeReference = TORTERIOAcTools.BlockRefGetAttRefLike(TrAct, attCollection, RollStartPntAttrName, OpenMode.ForRead)
 
         If attRollStartPt IsNot Nothing Then
@@ -1135,9 +1119,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
             For Each ptC As DBObject In carpetArray
                 Dim rxc As Teigha.Runtime.RXClass = ptC.GetRXClass()
                 If rxc.DxfName = "POINT" Then
-                    ptcarp = ptC
-                    Dim dBPoint As DBPoint = ptcarp
-                    rollStartPt = dBPoint.Position
+                    rollStartPt = DirectCast(ptC, DBPoint).Position
                     Exit For
                 End If
             Next
@@ -1194,13 +1176,13 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
 
                 ' Item1 is the cart at the picked line's start point.
-                Dim cartX As myCart = assignCart(AppSettings.getSharedInstance.CartLayername, Form, cartLine.StartPoint, tr1).Item1
-                If cartX.ObjID.IsValid AndAlso cartX.ObjID.IsErased = False Then
+                Dim startCart As myCart = assignCart(AppSettings.getSharedInstance.CartLayername, Form, cartLine.StartPoint, tr1).Item1
+                If startCart.ObjID.IsValid AndAlso startCart.ObjID.IsErased = False Then
 
-                    Dim aha As Integer = 0
+                    Dim cycInd As Integer = 0
                     Do
-                        aha += 1
-                        If aha > 100000 Then
+                        cycInd += 1
+                        If cycInd > 100000 Then
                             Exit Do
                         End If
                     Loop
@@ -1355,7 +1337,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
             acBlkTbl = trACT.GetObject(acCurDB.BlockTableId, OpenMode.ForRead)
 
-            Dim bComeSpace As BlockTableRecord = trACT.GetObject(acCurDB.CurrentSpaceId, OpenMode.ForWrite)
+            Dim curSpace As BlockTableRecord = trACT.GetObject(acCurDB.CurrentSpaceId, OpenMode.ForWrite)
 
             TORTERIOAcConn.AcSetFocus()
             Dim dInsPt As Point3d
@@ -1375,7 +1357,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                 Dim objId As ObjectId = CBoxToolsCAD.getBlockDefByBlockName(AppSettings.getSharedInstance.CartBlockname, True, True, acCurDB, trACT)
 
                 If objId.IsValid AndAlso objId.IsErased = False Then
-                    CBoxToolsCAD.insertBlockRef(objId, bComeSpace, dInsPt, dRot, pscale, newLayid, acCurDB, trACT)
+                    CBoxToolsCAD.insertBlockRef(objId, curSpace, dInsPt, dRot, pscale, newLayid, acCurDB, trACT)
                 Else
                     If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
                         TORTERIOMessaging.MessageAdd2("DWG des einzufügenden Blocks existiert nicht")
@@ -1386,10 +1368,10 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
                 If dwgBlockReference IsNot Nothing Then
 
-                    Dim myCarpBlockRef As BlockReference = Nothing
-                    myCarpBlockRef = New BlockReference(dInsPt, dwgBlockReference.ObjectId)
-                    bComeSpace.AppendEntity(myCarpBlockRef)
-                    trACT.AddNewlyCreatedDBObject(myCarpBlockRef, True)
+                    Dim cartBlockRef As BlockReference = Nothing
+                    cartBlockRef = New BlockReference(dInsPt, dwgBlockReference.ObjectId)
+                    curSpace.AppendEntity(cartBlockRef)
+                    trACT.AddNewlyCreatedDBObject(cartBlockRef, True)
 
                     ' Append attributes from the block definition
                     If dwgBlockReference.HasAttributeDefinitions() Then
@@ -1400,12 +1382,12 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
                                 If Not attDefinition.Constant Then
                                     Dim attributeReference As New AttributeReference()
-                                    attributeReference.SetAttributeFromBlock(attDefinition, myCarpBlockRef.BlockTransform)
-                                    attributeReference.Position = attDefinition.Position.TransformBy(myCarpBlockRef.BlockTransform)
+                                    attributeReference.SetAttributeFromBlock(attDefinition, cartBlockRef.BlockTransform)
+                                    attributeReference.Position = attDefinition.Position.TransformBy(cartBlockRef.BlockTransform)
                                     attributeReference.TextString = attDefinition.TextString
 
 
-                                    myCarpBlockRef.AttributeCollection.AppendAttribute(attributeReference)
+                                    cartBlockRef.AttributeCollection.AppendAttribute(attributeReference)
                                     trACT.AddNewlyCreatedDBObject(attributeReference, True)
                                 End If
                             End If
@@ -1446,16 +1428,16 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
         Dim ret As Boolean = True
         Dim height As Double = 2
         Dim width As Double = 2
-        Dim restop As Point3d
-        Dim objelemid As New ObjectId
+        Dim viewTarget As Point3d
+        Dim objId As New ObjectId
 
         Select Case Type
             Case "Point"
-                restop = Point
+                viewTarget = Point
             Case "Line"
-                objelemid = LineList(Integer.Parse(ObjName)).ObjID
+                objId = LineList(Integer.Parse(ObjName)).ObjID
             Case "Carpet"
-                objelemid = CarpList(ObjName).ObjID
+                objId = CarpList(ObjName).ObjID
         End Select
 
         Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
@@ -1463,13 +1445,13 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
         Dim lock1 As DocumentLock = Nothing
         Dim trAct As Transaction = Nothing
         Dim acCurEd As Editor = acDoc.Editor
-        Dim layout As LayoutManager = Nothing
+        Dim layoutMgr As LayoutManager = Nothing
         Dim view As ViewTableRecord = Nothing
         Try
             lock1 = acDoc.LockDocument()
             trAct = acDB.TransactionManager.StartTransaction
-            layout = LayoutManager.Current
-            layout.CurrentLayout = "model"
+            layoutMgr = LayoutManager.Current
+            layoutMgr.CurrentLayout = "model"
 
 
             Dim carpet As BlockReference = Nothing
@@ -1477,9 +1459,9 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
             Select Case Type
                 Case "Carpet"
-                    carpet = TryCast(trAct.GetObject(objelemid, OpenMode.ForRead), BlockReference)
+                    carpet = TryCast(trAct.GetObject(objId, OpenMode.ForRead), BlockReference)
                 Case "Line"
-                    line = TryCast(trAct.GetObject(objelemid, OpenMode.ForRead), Polyline)
+                    line = TryCast(trAct.GetObject(objId, OpenMode.ForRead), Polyline)
             End Select
 
 
@@ -1492,16 +1474,16 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                 Dim ptCenter As New Point3d((ptMax.X + ptMin.X) / 2, (ptMax.Y + ptMin.Y) / 2, 0)
                 ' Enlarges the view by 10/7 so the block fills 70% of it. Example: a block 2 m
                 ' wide gives a view 2.857 m wide.
-                height = (ptMax.Y - ptMin.Y) * (10 / 7)
-                width = (ptMax.X - ptMin.X) * (10 / 7)
+                height = (ptMax.Y - ptMin.Y) / pZoomConst
+                width = (ptMax.X - ptMin.X) / pZoomConst
 
-                restop = ptCenter
+                viewTarget = ptCenter
 
                 carpet.Highlight()
             ElseIf Not line Is Nothing Then
 
                 ' Lines keep the fixed 2 by 2 view, set on the start point.
-                restop = line.StartPoint()
+                viewTarget = line.StartPoint()
 
                 line.Highlight()
 
@@ -1509,7 +1491,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
             view.Height = height
             view.Width = width
-            view.Target = restop
+            view.Target = viewTarget
             ' With CenterPoint at the origin, the view is centred on Target.
             view.CenterPoint = Point2d.Origin
 
@@ -1549,7 +1531,6 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
         Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim acDB As Database = acDoc.Database
         Dim tr1 As Transaction = Nothing
-        Dim trGroupId As ObjectId = acDB.BlockTableId
         Dim bWorked As Boolean = True
         Dim selPolySet As SelectionSet = Nothing
         Dim selCartLines As New SortedList(Of Integer, myLine)
@@ -1578,11 +1559,11 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
             Dim cartSelection As SortedList(Of String, myCart) = New SortedList(Of String, myCart)
             Dim cartStartPt As Point3d = Point3d.Origin
             If selPolySet IsNot Nothing Then
-                For Each lineLj As ObjectId In selPolySet.GetObjectIds
+                For Each lineId As ObjectId In selPolySet.GetObjectIds
 
-                    If lineLj.IsValid AndAlso lineLj.IsErased = False Then
+                    If lineId.IsValid AndAlso lineId.IsErased = False Then
                         Dim cartLine As myLine = Nothing
-                        Dim poly As Polyline = TryCast(tr1.GetObject(lineLj, OpenMode.ForRead), Polyline)
+                        Dim poly As Polyline = TryCast(tr1.GetObject(lineId, OpenMode.ForRead), Polyline)
 
                         If poly IsNot Nothing Then
                             Dim initialID As Integer = nextID
@@ -1601,7 +1582,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                                 Continue For
                             End If
 
-                            cartLine = New myLine(initialID, lineLj, numberVerts, startCart)
+                            cartLine = New myLine(initialID, lineId, numberVerts, startCart)
                         Else
                             Continue For
                         End If
@@ -1629,7 +1610,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                 cartSelection = cartTuple.Item2
             End If
 
-            Dim carpletsOnLines As SortedList(Of String, myCarpet) = New SortedList(Of String, myCarpet)
+            Dim offLineCarpets As SortedList(Of String, myCarpet) = New SortedList(Of String, myCarpet)
 
 
             ' All form lists are rebuilt from the drawing on every refresh.
@@ -1642,18 +1623,18 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
             Form.tEmptyCarts.Clear()
             Form.tLineList.Clear()
             Form.LB_EmptyVerts.Items.Clear()
-            Dim carpletsFilter As String = "*"
+            Dim carpLayerFilter As String = "*"
             ' Settings may list several layers or names separated by ";". They are turned into the
             ' "," lists that selection filters use.
             If String.IsNullOrWhiteSpace(AppSettings.getSharedInstance.CarpLayerName) = False Then
-                carpletsFilter = AppSettings.getSharedInstance.CarpLayerName.Replace(";", ",")
+                carpLayerFilter = AppSettings.getSharedInstance.CarpLayerName.Replace(";", ",")
             End If
             Dim carpNameFilter As String = "*"
             If String.IsNullOrWhiteSpace(AppSettings.getSharedInstance.CarpBlockname) = False Then
                 carpNameFilter = AppSettings.getSharedInstance.CarpBlockname.Replace(";", ",")
             End If
 
-            Dim selCarpets As ObjectIdCollection = TORTERIOAcTools.getSelectionSet_ByDynamicBlockNames(acDoc.Editor, tr1, carpNameFilter, carpletsFilter, True, False, "")
+            Dim selCarpets As ObjectIdCollection = TORTERIOAcTools.getSelectionSet_ByDynamicBlockNames(acDoc.Editor, tr1, carpNameFilter, carpLayerFilter, True, False, "")
             Dim carpRef As String = Form.TXT_SheetPath.Text
             Dim carpRefData As New Dictionary(Of String, String)
             ' Without an existing sheet path, the reference table stays empty and the area grid is
@@ -1670,16 +1651,16 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
                 Dim carpList As New SortedList(Of String, myCarpet)
                 Dim carpListMult As New SortedList(Of String, myCarpet)
-                Dim carpOnCartVertIDList As New List(Of Point3d)
+                Dim emptyVertList As New List(Of Point3d)
                 If selCarpets IsNot Nothing AndAlso selCarpets.Count > 0 Then
                     Dim cycindex As Integer = 0
-                    Dim cycleCartInd As String = ""
+                    Dim multiCartKeys As String = ""
 
                     'loop lines and assign carpets
                     For Each lineJ As KeyValuePair(Of Integer, myLine) In selCartLines
 
                         Dim intersects As New SortedList(Of Integer, myPtObjPair)
-                        Dim intersects2 As New SortedList(Of Integer, myPtObjPair)
+                        Dim nonIntersects As New SortedList(Of Integer, myPtObjPair)
 
                         cycindex += 1
 
@@ -1689,18 +1670,18 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                         ' Empty vertices are not doubled, because getIntersects skips points it
                         ' already holds.
                         intersects = getIntersects(tr1, lineJ.Value, selCarpets).Item1
-                        intersects2 = getIntersects(tr1, lineJ.Value, selCarpets).Item2
-                        Dim carpList2 As SortedList(Of String, myCarpet) = readObjects(tr1, intersects2, carpRefData)
+                        nonIntersects = getIntersects(tr1, lineJ.Value, selCarpets).Item2
+                        Dim offLineCarpList As SortedList(Of String, myCarpet) = readObjects(tr1, nonIntersects, carpRefData)
 
-                        ' carpletsOnLines ends up holding the carpets that are off every line. It
+                        ' offLineCarpets ends up holding the carpets that are off every line. It
                         ' is seeded from the first line's off-line list and then cut down to the
                         ' keys that are also off each later line. Example: carpets A, B, C, with A
                         ' on cart 1 and B on cart 2, leave {B, C} and then {C}.
                         If cycindex = 1 Then
-                            carpletsOnLines = carpList2
+                            offLineCarpets = offLineCarpList
                         End If
                         Dim possKeysToDel As New List(Of KeyValuePair(Of String, myCarpet))
-                        For Each val As KeyValuePair(Of String, myCarpet) In carpletsOnLines
+                        For Each val As KeyValuePair(Of String, myCarpet) In offLineCarpets
                             possKeysToDel.Add(val)
                         Next
 
@@ -1709,8 +1690,8 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                         ' while it is being enumerated.
                         For i As Integer = possKeysToDelFiltered.GetUpperBound(0) To 0 Step -1
                             Dim valI As KeyValuePair(Of String, myCarpet) = possKeysToDelFiltered(i)
-                            If carpList2.ContainsKey(valI.Key) = False Then
-                                carpletsOnLines.Remove(valI.Key)
+                            If offLineCarpList.ContainsKey(valI.Key) = False Then
+                                offLineCarpets.Remove(valI.Key)
                             End If
                         Next
 
@@ -1738,11 +1719,11 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
                                         Form.tOnMultLineCarpList.Add(valI.Key.ToString, valI.Value)
                                     End If
-                                    cycleCartInd &= valI.Key & ","
+                                    multiCartKeys &= valI.Key & ","
                                     TORTERIOAcConn.AcSendMessage("Wagen zu Teppich Verbindungen ... offensichtlich Strukturfehler, ein Teppich auf mehreren Wagen" & vbNewLine & "Key: " & valI.Key, True, False, True)
                                 End If
                             Catch ex As Exception
-                                cycleCartInd &= valI.Key & ","
+                                multiCartKeys &= valI.Key & ","
                                 TORTERIOAcConn.AcSendMessage("Wagen zu Teppich Verbindungen ... offensichtlich Strukturfehler, ein Teppich auf mehreren Wagen" & vbNewLine & "Key: " & valI.Key, True, False, True)
                             End Try
                         Next
@@ -1751,21 +1732,21 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                         ' show up among the empty vertices.
                         For Each valI As KeyValuePair(Of Integer, myPtObjPair) In intersects
                             If valI.Value.ObjID.IsErased OrElse valI.Value.ObjID.IsValid = False Then
-                                carpOnCartVertIDList.Add(valI.Value.Position)
+                                emptyVertList.Add(valI.Value.Position)
                             End If
                         Next
                         ' The area grid needs both the cart-area attribute name setting and a
                         ' non-empty thickness table. Without either, the warning label is shown
                         ' instead.
                         If String.IsNullOrWhiteSpace(AppSettings.getSharedInstance.AttName_CartArea) = False Then
-                            Dim firstProjLine As Boolean = False
+                            Dim firstLine As Boolean = False
                             ' Only the first line clears the grid; later lines append below it.
                             If cycindex = 1 Then
-                                firstProjLine = True
+                                firstLine = True
                             End If
                             If carpRefData IsNot Nothing AndAlso carpRefData.Count > 0 Then
 
-                                If generateGrid(lineJ, carpListNew, carpRefData, Form, firstProjLine) = False Then
+                                If generateGrid(lineJ, carpListNew, carpRefData, Form, firstLine) = False Then
                                     Form.TB_NoRefData.Visible = True
 
                                     If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
@@ -1795,14 +1776,14 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                         End If
 
                         For Each cartLineVertJEmpty As Point3d In lineJ.Value.Empty
-                            If carpOnCartVertIDList.Contains(cartLineVertJEmpty) = False Then
-                                carpOnCartVertIDList.Add(cartLineVertJEmpty)
+                            If emptyVertList.Contains(cartLineVertJEmpty) = False Then
+                                emptyVertList.Add(cartLineVertJEmpty)
                             End If
                         Next
                     Next
 
-                    If Not String.IsNullOrEmpty(cycleCartInd) Then
-                        MsgBox("Wagen zu Teppich Verbindungen ... offensichtlich Strukturfehler, ein Teppich auf mehreren Wagen" & vbNewLine & "Keys: " & cycleCartInd)
+                    If Not String.IsNullOrEmpty(multiCartKeys) Then
+                        MsgBox("Wagen zu Teppich Verbindungen ... offensichtlich Strukturfehler, ein Teppich auf mehreren Wagen" & vbNewLine & "Keys: " & multiCartKeys)
                     End If
 
                     Dim multiLineCarpObjIdColl As New ObjectIdCollection
@@ -1825,9 +1806,9 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                         End If
                     Next
 
-                    If carpOnCartVertIDList.Count > 0 Then
+                    If emptyVertList.Count > 0 Then
                         Form.LB_EmptyVerts.Items.Clear()
-                        For Each pI As Point3d In carpOnCartVertIDList
+                        For Each pI As Point3d In emptyVertList
                             Form.LB_EmptyVerts.Items.Add(pI)
                         Next
 
@@ -1843,24 +1824,24 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
                 Else
                     If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
-                        TORTERIOMessaging.MessageAdd2("Keine Teppiche auf Layer '" & carpletsFilter & "' gefunden")
+                        TORTERIOMessaging.MessageAdd2("Keine Teppiche auf Layer '" & carpLayerFilter & "' gefunden")
                     Else
-                        TORTERIOMessaging.MessageAdd2("Could not find carpets on layer '" & carpletsFilter & "' found")
+                        TORTERIOMessaging.MessageAdd2("Could not find carpets on layer '" & carpLayerFilter & "' found")
                     End If
                 End If
 
             Else
                 'show all carpet blocks from layer
-                Dim carpletsWithoutLines As New SortedList(Of Integer, myPtObjPair)
+                Dim allCarpets As New SortedList(Of Integer, myPtObjPair)
                 ' When there is no cart line at all, every carpet counts as off-line.
-                carpletsWithoutLines = getAllCarpets(tr1, selCarpets)
-                carpletsOnLines = readObjects(tr1, carpletsWithoutLines, carpRefData)
+                allCarpets = getAllCarpets(tr1, selCarpets)
+                offLineCarpets = readObjects(tr1, allCarpets, carpRefData)
             End If
 
 
             'carpets not on lines
-            Dim offLineCarpObjIdColl2 As New ObjectIdCollection
-            For Each carpI As myCarpet In carpletsOnLines.Values
+            Dim offLineCarpObjIdColl As New ObjectIdCollection
+            For Each carpI As myCarpet In offLineCarpets.Values
                 If String.IsNullOrWhiteSpace(carpI.Pos) = False Then
                     If Form.tAllCarpList.ContainsKey(carpI.Pos) = False Then
                         Form.tAllCarpList.Add(carpI.Pos, carpI)
@@ -1868,8 +1849,8 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                     If Form.tOffLineCarpetList.ContainsKey(carpI.Pos) = False Then
                         Form.tOffLineCarpetList.Add(carpI.Pos, carpI)
                     End If
-                    If offLineCarpObjIdColl2.Contains(carpI.ObjID) = False Then
-                        offLineCarpObjIdColl2.Add(carpI.ObjID)
+                    If offLineCarpObjIdColl.Contains(carpI.ObjID) = False Then
+                        offLineCarpObjIdColl.Add(carpI.ObjID)
                     End If
                 Else
                     If Form.tAllCarpList.ContainsKey(carpI.ObjID.ToString) = False Then
@@ -1878,8 +1859,8 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                     If Form.tOffLineCarpetList.ContainsKey(carpI.ObjID.ToString) = False Then
                         Form.tOffLineCarpetList.Add(carpI.ObjID.ToString, carpI)
                     End If
-                    If offLineCarpObjIdColl2.Contains(carpI.ObjID) = False Then
-                        offLineCarpObjIdColl2.Add(carpI.ObjID)
+                    If offLineCarpObjIdColl.Contains(carpI.ObjID) = False Then
+                        offLineCarpObjIdColl.Add(carpI.ObjID)
                     End If
                 End If
             Next
@@ -2042,7 +2023,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
         Dim warningSymLayer As String = ""
         Dim warningSymLayerColor As Short
 
-        Dim transfered As Boolean = False
+        Dim ownTransaction As Boolean = False
         If SymType = 1 Then
 
             warningSymLayer = AppSettings.getSharedInstance.WarnSymLayerMissing
@@ -2058,7 +2039,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                 lock1 = acDoc.LockDocument()
                 If TrAct Is Nothing Then
                     TrAct = acDB.TransactionManager.StartTransaction
-                    transfered = True
+                    ownTransaction = True
                 End If
 
                 Dim myBtr As BlockTableRecord = TORTERIOAcTools.getModelSpace(TrAct, acDB, OpenMode.ForWrite)
@@ -2074,8 +2055,8 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                 Next
 
 
-                For Each carpSymLoop As ObjectId In ObjIDColl
-                    Dim oblock As BlockReference = TrAct.GetObject(carpSymLoop, OpenMode.ForRead)
+                For Each carpId As ObjectId In ObjIDColl
+                    Dim carpBlock As BlockReference = TrAct.GetObject(carpId, OpenMode.ForRead)
 
                     Dim etColl As DBObjectCollection = New DBObjectCollection()
 
@@ -2083,7 +2064,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                     Try
                         ' Exploded copies are in drawing coordinates; only hatches are kept, and
                         ' the rest are disposed.
-                        oblock.Explode(etColl)
+                        carpBlock.Explode(etColl)
                         For Each et As Entity In etColl
                             If et.[GetType]().Equals(GetType(Teigha.DatabaseServices.Hatch)) Then
                                 Dim hat As Teigha.DatabaseServices.Hatch = CType(et, Teigha.DatabaseServices.Hatch)
@@ -2094,7 +2075,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                                 hat.SetHatchPattern(HatchPatternType.UserDefined, "_USER")
                                 ' Pattern lines run 45 degrees off the block's rotation, expressed
                                 ' in radians.
-                                hat.PatternAngle = oblock.Rotation + (45 / 180 * Math.PI)
+                                hat.PatternAngle = carpBlock.Rotation + (45 / 180 * Math.PI)
                                 hat.PatternScale = 0.15
                                 hat.EvaluateHatch(True)
                                 myBtr.AppendEntity(hat)
@@ -2133,7 +2114,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
             End Try
             ' Commits only a transaction this method started; a caller's transaction stays with
             ' the caller.
-            If transfered = True Then
+            If ownTransaction = True Then
                 TrAct.Commit()
             End If
         Else
@@ -2174,7 +2155,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                 Else
                     ' find a free sheet name
                     For i As Integer = 1 To 10000
-                        sheetname = "TeppichWagen(" & i.ToString & ")"
+                        sheetname = pSheetName & "(" & i.ToString & ")"
                         Try
                             ' A missing name returns Nothing, which marks the first free number.
                             If p.Workbook.Worksheets(sheetname) Is Nothing Then
@@ -2197,10 +2178,10 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
             End If
 
             Dim wsh As ExcelWorksheet = p.Workbook.Worksheets.Add(sheetname)
-            Dim i2 As Integer = 1
+            Dim col As Integer = 1
             For Each colI As DataGridViewColumn In Grid.Columns
-                wsh.Cells(1, i2).Value = colI.HeaderText
-                i2 += 1
+                wsh.Cells(1, col).Value = colI.HeaderText
+                col += 1
             Next
             Dim j As Integer = 2
             For Each rowI As DataGridViewRow In Grid.Rows
