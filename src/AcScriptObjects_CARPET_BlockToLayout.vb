@@ -274,12 +274,11 @@ Public Class AcScriptObjects_CARPET_BlockToLayout
         Private pFrozen As List(Of String)
 
         ''' <summary>
-        ''' The Length argument is stored as Width. Frozen may stay Nothing, so readers of Frozen
-        ''' must allow for that.
+        ''' Frozen may stay Nothing, so readers of Frozen must allow for that.
         ''' </summary>
         Public Sub New(ByVal Name As String,
                        ByVal Height As Double,
-                       ByVal Length As Double,
+                       ByVal Width As Double,
                        ByVal PaperHeight As Double,
                        ByVal PaperWidth As Double,
                        ByVal VPScale As Double,
@@ -292,7 +291,7 @@ Public Class AcScriptObjects_CARPET_BlockToLayout
             ' The constructor stores Name untrimmed; only the setter trims.
             pName = Name
             pHeight = Height
-            pWidth = Length
+            pWidth = Width
             pPaperHeight = PaperHeight
             pPaperWidth = PaperWidth
             pPaperScale = PaperScale
@@ -311,8 +310,8 @@ Public Class AcScriptObjects_CARPET_BlockToLayout
             Get
                 Return pWidth
             End Get
-            Set(nlen As Double)
-                pWidth = nlen
+            Set(nWidth As Double)
+                pWidth = nWidth
             End Set
         End Property
 
@@ -324,8 +323,8 @@ Public Class AcScriptObjects_CARPET_BlockToLayout
             Get
                 Return pHeight
             End Get
-            Set(ndir As Double)
-                pHeight = ndir
+            Set(nHeight As Double)
+                pHeight = nHeight
             End Set
         End Property
 
@@ -363,8 +362,8 @@ Public Class AcScriptObjects_CARPET_BlockToLayout
             Get
                 Return pPaperWidth
             End Get
-            Set(nPaperLength As Double)
-                pPaperWidth = nPaperLength
+            Set(nPaperWidth As Double)
+                pPaperWidth = nPaperWidth
             End Set
         End Property
 
@@ -475,8 +474,8 @@ Public Class AcScriptObjects_CARPET_BlockToLayout
             Get
                 Return pLength
             End Get
-            Set(nlen As Double)
-                pLength = nlen
+            Set(nLength As Double)
+                pLength = nLength
             End Set
         End Property
 
@@ -488,8 +487,8 @@ Public Class AcScriptObjects_CARPET_BlockToLayout
             Get
                 Return pWidth
             End Get
-            Set(ndir As Double)
-                pWidth = ndir
+            Set(nWidth As Double)
+                pWidth = nWidth
             End Set
         End Property
 

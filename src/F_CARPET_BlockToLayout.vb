@@ -42,8 +42,8 @@ Partial Friend Class F_CARPET_BlockToLayout
                 Dim tNewPLayoutDict = importLayouts(tLayoutPath)
                 If tNewPLayoutDict IsNot Nothing Then
                     pLayoutDict = tNewPLayoutDict
-                    For Each tYxa In tNewPLayoutDict
-                        LB_Layouts.Items.Add(tYxa.Key)
+                    For Each tEntry In tNewPLayoutDict
+                        LB_Layouts.Items.Add(tEntry.Key)
                     Next
                 End If
             End If
@@ -141,8 +141,8 @@ Partial Friend Class F_CARPET_BlockToLayout
                 Dim tLayoutDict As Dictionary(Of String, AcScriptObjects_CARPET_BlockToLayout.myLayout) = importLayouts(tPath)
                 If tLayoutDict IsNot Nothing Then
                     pLayoutDict = tLayoutDict
-                    For Each tYxa In tLayoutDict
-                        LB_Layouts.Items.Add(tYxa.Key)
+                    For Each tEntry In tLayoutDict
+                        LB_Layouts.Items.Add(tEntry.Key)
                     Next
                 Else 'empty layoutdict, couldn't import
                     ' importLayouts returns Nothing only when the file cannot be opened. A
@@ -375,8 +375,8 @@ Partial Friend Class F_CARPET_BlockToLayout
         ' the next successful refresh.
         If tNewCarpetBlockList IsNot Nothing Then
             tBlockRefList = tNewCarpetBlockList
-            For Each tYxa In tNewCarpetBlockList
-                LB_Blocks.Items.Add(tYxa.Key)
+            For Each tEntry In tNewCarpetBlockList
+                LB_Blocks.Items.Add(tEntry.Key)
             Next
         End If
     End Sub
@@ -434,8 +434,8 @@ Partial Friend Class F_CARPET_BlockToLayout
                 Dim tLayoutDict As Dictionary(Of String, AcScriptObjects_CARPET_BlockToLayout.myLayout) = importLayouts(tPathCheck)
                 If tLayoutDict IsNot Nothing Then
                     pLayoutDict = tLayoutDict
-                    For Each tYxa In tLayoutDict
-                        LB_Layouts.Items.Add(tYxa.Key)
+                    For Each tEntry In tLayoutDict
+                        LB_Layouts.Items.Add(tEntry.Key)
                     Next
                 Else 'empty layoutdict, couldn't import
                     If LanguageCodeShort.ToUpper.StartsWith("DE") Then
@@ -461,8 +461,8 @@ Partial Friend Class F_CARPET_BlockToLayout
         Dim tMsgId As Long = MessagesLastID(MsgTypes.All)
 
         If Not LB_Blocks.SelectedIndex < 0 Then
-            Dim tSelCarray As AcScriptObjects_CARPET_BlockToLayout.Carpet = tBlockRefList.Item(LB_Blocks.SelectedItem.ToString)
-            If zoomToObject(tSelCarray) Then
+            Dim tSelCarpet As AcScriptObjects_CARPET_BlockToLayout.Carpet = tBlockRefList.Item(LB_Blocks.SelectedItem.ToString)
+            If zoomToObject(tSelCarpet) Then
             Else 'something went wrong
                 If LanguageCodeShort.ToUpper.StartsWith("DE") Then
                     MessageAdd2("Fehler beim Zoomen", Nothing, MsgTypes.All, False, Nothing)
@@ -581,7 +581,7 @@ Partial Friend Class F_CARPET_BlockToLayout
                     Dim tPaperHeight As Double = tLayout.PlotPaperSize.Y
                     ' This is the paper area, e.g. 297 x 210 gives 62370. It is the upper bound
                     ' for the chosen viewport's area.
-                    Dim tPaperRelation As Double = tPaperHeight * tPaperWidth
+                    Dim tPaperArea As Double = tPaperHeight * tPaperWidth
                     Dim tPaperUnit As String = ""
                     If tLayout.PlotPaperUnits = PlotPaperUnit.Inches Then
                         tPaperUnit = "inch"
@@ -635,7 +635,7 @@ Partial Friend Class F_CARPET_BlockToLayout
                     ' Example: on a 297 x 210 sheet, a viewport 300 wide marks the layout invalid,
                     ' and fitsOnPaper never picks invalid layouts. So does a layout without a
                     ' viewport of its own, which has no frozen layers either.
-                    If tSelVPID.IsNull OrElse tSelVPArea > tPaperRelation OrElse tSelVPheight > tPaperHeight OrElse tSelVPwidth > tPaperWidth Then
+                    If tSelVPID.IsNull OrElse tSelVPArea > tPaperArea OrElse tSelVPheight > tPaperHeight OrElse tSelVPwidth > tPaperWidth Then
                         tLayoutValid = False
                     End If
 
@@ -760,29 +760,29 @@ Partial Friend Class F_CARPET_BlockToLayout
         Dim tVPLeftoverAreaFitmatch As Double = Double.MaxValue 'die Groesse der ungenutzten Flaeche im Viewport. also die Flaeche die zusaetzlich zum block noch über bleibt. je kleiner, desto besser
 
         Try
-            For Each tYxa As AcScriptObjects_CARPET_BlockToLayout.myLayout In LayoutDict.Values
-                Dim tLayoutArea As Double = tYxa.Height * tYxa.Width
+            For Each tLayout As AcScriptObjects_CARPET_BlockToLayout.myLayout In LayoutDict.Values
+                Dim tLayoutArea As Double = tLayout.Height * tLayout.Width
                 ' Block sizes are scaled by the viewport scale into paper units. Example: Width
                 ' 4000 and Length 3000 at VPScale 0.01 give 40 and 30, area 1200. A layout with
                 ' Height 50 and Width 60 (area 3000) fits, with 1800 left over.
-                Dim tBlockWidth As Double = tSelBlRef.Width * tYxa.VPScale
-                Dim tBlockHeigth As Double = tSelBlRef.Length * tYxa.VPScale
-                Dim tBlockArea As Double = tBlockHeigth * tBlockWidth
+                Dim tBlockWidth As Double = tSelBlRef.Width * tLayout.VPScale
+                Dim tBlockHeight As Double = tSelBlRef.Length * tLayout.VPScale
+                Dim tBlockArea As Double = tBlockHeight * tBlockWidth
 
                 ' Only layouts flagged valid are compared. The area check is a quick exit before
                 ' the side checks.
                 If tBlockArea > tLayoutArea Then
                     'Layout is to small
-                ElseIf tYxa.Valid Then
+                ElseIf tLayout.Valid Then
                     If tBlockArea <= tLayoutArea Then
-                        If tBlockHeigth <= tYxa.Width AndAlso tBlockWidth <= tYxa.Height Then
+                        If tBlockHeight <= tLayout.Width AndAlso tBlockWidth <= tLayout.Height Then
                             If tVPLeftoverAreaFitmatch = 0 Then
                                 tVPLeftoverAreaFitmatch = tLayoutArea - tBlockArea
-                                tMatchedLayout = tYxa.Name
+                                tMatchedLayout = tLayout.Name
                             Else
                                 If tLayoutArea - tBlockArea < tVPLeftoverAreaFitmatch Then
                                     tVPLeftoverAreaFitmatch = tLayoutArea - tBlockArea
-                                    tMatchedLayout = tYxa.Name
+                                    tMatchedLayout = tLayout.Name
                                 ElseIf tLayoutArea - tBlockArea >= tVPLeftoverAreaFitmatch Then
                                 End If
 
@@ -1337,7 +1337,7 @@ Partial Friend Class F_CARPET_BlockToLayout
         Dim AcadDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim CurDB As Database = AcadDoc.Database
         Dim tTr As Transaction = Nothing
-        Dim tLayoutIDs As List(Of String) = New List(Of String) 'layers that do not exist in the drawing
+        Dim tMissingLayers As List(Of String) = New List(Of String)
 
         Dim DLock As DocumentLock = Nothing
 
@@ -1347,9 +1347,9 @@ Partial Friend Class F_CARPET_BlockToLayout
             tTr = CurDB.TransactionManager.StartTransaction()
 
             Dim tLayoutMgr As LayoutManager = LayoutManager.Current
-            Dim tlayout As ObjectId = tLayoutMgr.GetLayoutId(LayoutName)
+            Dim tLayoutId As ObjectId = tLayoutMgr.GetLayoutId(LayoutName)
 
-            Dim curLayout As Layout = CType(tTr.GetObject(tlayout, OpenMode.ForWrite), Layout)
+            Dim curLayout As Layout = CType(tTr.GetObject(tLayoutId, OpenMode.ForWrite), Layout)
 
             'Freeze in viewports
             Dim tVPList As New ObjectIdCollection
@@ -1379,7 +1379,7 @@ Partial Friend Class F_CARPET_BlockToLayout
                                     Dim tLID As ObjectId = tLayersTable.Item(tLayerN)
                                     tIDColl.Add(tLID)
                                 Else
-                                    tLayoutIDs.Add(tLayerN)
+                                    tMissingLayers.Add(tLayerN)
                                 End If
                             End If
                         Next
@@ -1467,8 +1467,7 @@ Partial Friend Class F_CARPET_BlockToLayout
     ''' <param name="FilterList">List of filter strings for pre-filtering BlockNames by BlockAttribute Name</param>
     ''' <returns>Sorted list of all blockreferences on the current drawing</returns>
     Private Function generateCarpetList(ByVal Selection As Bricscad.EditorInput.PromptSelectionResult, ByVal TrAct As Transaction, Optional ByVal FilterList As List(Of String) = Nothing) As SortedList(Of String, AcScriptObjects_CARPET_BlockToLayout.Carpet)
-        Dim tCarpetList As SortedList(Of String, AcScriptObjects_CARPET_BlockToLayout.Carpet) = Nothing
-        tCarpetList = New SortedList(Of String, AcScriptObjects_CARPET_BlockToLayout.Carpet)
+        Dim tCarpetList As New SortedList(Of String, AcScriptObjects_CARPET_BlockToLayout.Carpet)
         Try
             Dim tObjIDs() As ObjectId = Selection.Value.GetObjectIds
             For Index As Integer = 0 To tObjIDs.Length - 1
@@ -1522,12 +1521,12 @@ Partial Friend Class F_CARPET_BlockToLayout
                                 End If
                             Next
                         End If
-                        Dim tExtends3D As Extents3d = getExtents(tBlRefClone)
+                        Dim tExtents3D As Extents3d = getExtents(tBlRefClone)
                         ' Length is the X extent and Width the Y extent, rounded to 6 decimals. A
                         ' block without curves gives 0 for both, which fitsOnPaper turns into
                         ' "NoValues".
-                        tLength = Math.Round((tExtends3D.MaxPoint.X - tExtends3D.MinPoint.X), 6)
-                        tWidth = Math.Round(tExtends3D.MaxPoint.Y - tExtends3D.MinPoint.Y, 6)
+                        tLength = Math.Round((tExtents3D.MaxPoint.X - tExtents3D.MinPoint.X), 6)
+                        tWidth = Math.Round(tExtents3D.MaxPoint.Y - tExtents3D.MinPoint.Y, 6)
 
                         Dim strName As String = ""
 
@@ -1554,8 +1553,7 @@ Partial Friend Class F_CARPET_BlockToLayout
                         If tBlRef.AttributeCollection IsNot Nothing Then
                             Dim tCurAttrNames As New List(Of String) 'list of contained values to check if all given values are contained in block
 
-                            For Each objid As Object In tBlRef.AttributeCollection
-                                Dim EN As ObjectId = CType(objid, ObjectId)
+                            For Each EN As ObjectId In tBlRef.AttributeCollection
                                 If EN.IsValid AndAlso Not EN.IsErased Then
                                     Dim AR As AttributeReference = CType(TrAct.GetObject(EN, OpenMode.ForRead), AttributeReference)
                                     ' Tags are compared in upper case, so filters and the
@@ -1700,18 +1698,18 @@ Partial Friend Class F_CARPET_BlockToLayout
             Dim tEMin As Point3d = tBBoxExt.MinPoint
             Dim tCenter As Point2d = New Point2d((tEMax.X + tEMin.X) / 2, (tEMax.Y + tEMin.Y) / 2)
 
-            Dim tNewLayout As ViewTableRecord = New ViewTableRecord
+            Dim tNewView As ViewTableRecord = New ViewTableRecord
             ' The factor 10/7 adds padding: a block 700 wide gives a view 1000 wide, leaving 150
             ' on each side.
-            tNewLayout.Height = (tEMax.Y - tEMin.Y) * 10 / 7
-            tNewLayout.Width = (tEMax.X - tEMin.X) * 10 / 7
+            tNewView.Height = (tEMax.Y - tEMin.Y) * 10 / 7
+            tNewView.Width = (tEMax.X - tEMin.X) * 10 / 7
 
-            tNewLayout.Target = New Point3d(tCenter.X, tCenter.Y, 0)
+            tNewView.Target = New Point3d(tCenter.X, tCenter.Y, 0)
             ' With CenterPoint at the origin, the view is centred on Target, the block's
             ' bounding-box centre.
-            tNewLayout.CenterPoint = Point2d.Origin
+            tNewView.CenterPoint = Point2d.Origin
 
-            tEditor.SetCurrentView(tNewLayout)
+            tEditor.SetCurrentView(tNewView)
             tBlRef.Highlight()
 
             tTrX.Commit()
