@@ -6,7 +6,7 @@ Imports Settings = TORTERIO.CBox.My.MySettings
 Imports Sheet = TORTERIO.CBox.AcScriptObjects_CARPET_BlockToLayout.myLayout
 
 ''' <summary>
-''' B1 to B11: the block-to-layout item started at Main(doc) on a drawing opened in the CAD stand-in,
+''' The block-to-layout item started at Main(doc) on a drawing opened in the CAD stand-in,
 ''' then its window worked through its controls; then the rules these jobs rest on. The scene
 ''' (BlockToLayoutScene): R1 is 4000 x 2000 (80 x 40 at 1:50), M1 15000 x 10000, BIG 30000 x 20000.
 ''' </summary>
@@ -27,7 +27,7 @@ Public Class BlockToLayoutTests
     End Function
 
     <Fact>
-    Public Sub B1_MainOpensOneWindowOnTheDrawingWithSettingsBlocksAndLayouts()
+    Public Sub MainOpensOneWindowOnTheDrawingWithSettingsBlocksAndLayouts()
         German(Sub()
                    Dim doc = OpenDrawing(Drawing())
                    Dim tpl = Template()
@@ -46,7 +46,7 @@ Public Class BlockToLayoutTests
     End Sub
 
     <Fact>
-    Public Sub B2_NeuLadenListsInsertionsByDisplayValueBothAttributeFiltersAndLayer()
+    Public Sub NeuLadenListsInsertionsByDisplayValueBothAttributeFiltersAndLayer()
         German(Sub()
                    Dim f = Window(OpenDrawing(Drawing()), "", "", "")
                    f.TB_DisplayName.Text = "name"
@@ -63,7 +63,7 @@ Public Class BlockToLayoutTests
     End Sub
 
     <Fact>
-    Public Sub B3_TemplateLayoutsLoadFromThePathBoxNeuLadenAndTheFileBrowser()
+    Public Sub TemplateLayoutsLoadFromThePathBoxNeuLadenAndTheFileBrowser()
         German(Sub()
                    Dim f = Window(OpenDrawing(Drawing()))
                    Assert.Empty(f.LB_Layouts.Items)
@@ -91,7 +91,7 @@ Public Class BlockToLayoutTests
     End Sub
 
     <Fact>
-    Public Sub B4_SelectingABlockShowsItAndSelectsTheSmallestLayoutThatHoldsIt()
+    Public Sub SelectingABlockShowsItAndSelectsTheSmallestLayoutThatHoldsIt()
         German(Sub()
                    Dim f = StandardWindow()
                    f.LB_Blocks.SelectedItem = "R1"
@@ -108,7 +108,7 @@ Public Class BlockToLayoutTests
     End Sub
 
     <Fact>
-    Public Sub B5_SelectingALayoutShowsItsDetails()
+    Public Sub SelectingALayoutShowsItsDetails()
         German(Sub()
                    Dim f = StandardWindow()
                    Dim a3 = Shown(f, "A3")
@@ -120,7 +120,7 @@ Public Class BlockToLayoutTests
     End Sub
 
     <Fact>
-    Public Sub B6_LayoutErstellenEinzelnBuildsTheBlocksLayoutFromTheTemplateLayout()
+    Public Sub LayoutErstellenEinzelnBuildsTheBlocksLayoutFromTheTemplateLayout()
         German(Sub()
                    Dim f = StandardWindow()
                    f.LB_Blocks.SelectedItem = "R1"
@@ -149,7 +149,7 @@ Public Class BlockToLayoutTests
     End Sub
 
     <Fact>
-    Public Sub B7_LayoutErstellenGesamtGivesEachBlockItsBestLayoutAndNamesTheOthers()
+    Public Sub LayoutErstellenGesamtGivesEachBlockItsBestLayoutAndNamesTheOthers()
         German(Sub()
                    Dim f = StandardWindow()
                    Dim shownText = Said(Sub() f.B_CreateAllLayouts.PerformClick())
@@ -160,7 +160,7 @@ Public Class BlockToLayoutTests
     End Sub
 
     <Fact>
-    Public Sub B8_ZoomShowsTheSelectedBlockInModelSpace()
+    Public Sub ZoomShowsTheSelectedBlockInModelSpace()
         German(Sub()
                    Dim f = StandardWindow()
                    Assert.Equal("Blatt1", LayoutManager.Current.CurrentLayout)
@@ -175,7 +175,7 @@ Public Class BlockToLayoutTests
     End Sub
 
     <Fact>
-    Public Sub B9_ZumLayoutMakesTheBlocksLayoutCurrent()
+    Public Sub ZumLayoutMakesTheBlocksLayoutCurrent()
         German(Sub()
                    Dim f = StandardWindow()
                    f.LB_Blocks.SelectedItem = "X9"
@@ -188,7 +188,7 @@ Public Class BlockToLayoutTests
     End Sub
 
     <Fact>
-    Public Sub B10_DetailsShowsOrHidesBothGridsAndSetsTheWidth()
+    Public Sub DetailsShowsOrHidesBothGridsAndSetsTheWidth()
         German(Sub()
                    Dim f = Window(OpenDrawing(Drawing()))
                    f.CB_Details.Checked = True
@@ -199,7 +199,7 @@ Public Class BlockToLayoutTests
     End Sub
 
     <Fact>
-    Public Sub B11_ClosingSavesTheSettingsAndTheNextMainRestoresThem()
+    Public Sub ClosingSavesTheSettingsAndTheNextMainRestoresThem()
         German(Sub()
                    Dim doc = OpenDrawing(Drawing()), tpl = Template()
                    Dim f = Window(doc, "", "NAME", "")
@@ -222,7 +222,7 @@ Public Class BlockToLayoutTests
     ''' <summary>
     ''' fitsOnPaper: of the valid layouts whose viewport holds the block side by side at its scale,
     ''' the one with the least room left, the first on a tie; a block without size ("NoValues")
-    ''' keeps the selection. (No fit: B4.)
+    ''' keeps the selection. (No fit: SelectingABlockShowsItAndSelectsTheSmallestLayoutThatHoldsIt.)
     ''' </summary>
     <Fact>
     Public Sub FitsOnPaperTakesTheTightestValidLayoutAndKeepsTheSelectionForABlockWithoutSize()

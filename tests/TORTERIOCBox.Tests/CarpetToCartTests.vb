@@ -7,7 +7,7 @@ Imports TORTERIO.CBox
 Imports TORTERIO.CBox.AcScriptObjects_CARPET_CarpetToCart
 Imports D = TORTERIOCBox.Tests.CarpetDrawing
 
-''' <summary>C1-C13: carpet to cart as the program runs it (Main, then the window), then the rules the jobs rest on.</summary>
+''' <summary>Carpet to cart as the program runs it (Main, then the window), then the rules the jobs rest on.</summary>
 Public Class CarpetToCartTests
     Implements IDisposable
 
@@ -71,7 +71,7 @@ Public Class CarpetToCartTests
     End Sub
 
     <Fact>
-    Public Sub C1_MainReadsCartsLinesAndCarpetsAndWritesTheCartAttributes()
+    Public Sub MainReadsCartsLinesAndCarpetsAndWritesTheCartAttributes()
         UI.Run(Sub()
                    ' Cart 4's line also reaches P2; a second cart with ID 2 has a line to P4; a line starts on no cart.
                    Dim u = D.Start(Yard().Cart("4", 1, 60, "5").Line(1, 60, 10.5, 5).Cart("2", 1, 80, "5").Line(1, 80, 10.5, 30).Line(30, 30, 40, 30))
@@ -87,7 +87,7 @@ Public Class CarpetToCartTests
     End Sub
 
     <Fact>
-    Public Sub C2_ThicknessTableFillsTheGridPerCart()
+    Public Sub ThicknessTableFillsTheGridPerCart()
         UI.Run(Sub()
                    D.Start(Yard())
                    Assert.True(W.TB_NoRefData.Visible)
@@ -120,7 +120,7 @@ Public Class CarpetToCartTests
     End Sub
 
     <Fact>
-    Public Sub C3_ExportWritesTheGridIntoTeppichWagenSheets()
+    Public Sub ExportWritesTheGridIntoTeppichWagenSheets()
         UI.Run(Sub()
                    D.Start(Yard(), Thickness())
                    Dim u As New User
@@ -150,7 +150,7 @@ Public Class CarpetToCartTests
     End Sub
 
     <Fact>
-    Public Sub C4_DrawLineRunsFromTheCartThroughThePickedCarpets()
+    Public Sub DrawLineRunsFromTheCartThroughThePickedCarpets()
         UI.Run(Sub()
                    D.Start(Yard(), Thickness())
                    Dim u As New User
@@ -170,7 +170,7 @@ Public Class CarpetToCartTests
     End Sub
 
     <Fact>
-    Public Sub C5_InsertBlockPutsACartWithItsAttributesAtThePickedPoint()
+    Public Sub InsertBlockPutsACartWithItsAttributesAtThePickedPoint()
         UI.Run(Sub()
                    D.Start(Yard())
                    Dim u As New User
@@ -184,7 +184,7 @@ Public Class CarpetToCartTests
     End Sub
 
     <Fact>
-    Public Sub C6_RotateCarpetTurnsItHalfWayAndMovesItsVertex()
+    Public Sub RotateCarpetTurnsItHalfWayAndMovesItsVertex()
         UI.Run(Sub()
                    D.Start(Yard())
                    Dim u As New User
@@ -201,7 +201,7 @@ Public Class CarpetToCartTests
     End Sub
 
     <Fact>
-    Public Sub C7_HatchButtonsMarkCarpetsOnNoCartAndOnSeveralCarts()
+    Public Sub HatchButtonsMarkCarpetsOnNoCartAndOnSeveralCarts()
         UI.Run(Sub()
                    D.Start(Yard().Cart("4", 1, 60, "5").Line(1, 60, 10.5, 5))
                    ' The marks follow their carpet's rotation: P4 and P5 (on no cart) turned by 1, P2 (on two carts) not.
@@ -219,7 +219,7 @@ Public Class CarpetToCartTests
     End Sub
 
     <Fact>
-    Public Sub C8_ZoomToCarpetCartLineEmptyCartAndEmptyVertex()
+    Public Sub ZoomToCarpetCartLineEmptyCartAndEmptyVertex()
         UI.Run(Sub()
                    D.Start(Yard())
                    Dim u As New User
@@ -244,7 +244,7 @@ Public Class CarpetToCartTests
     End Sub
 
     <Fact>
-    Public Sub C9_ClickingACartOrACarpetMarksItsCarpetsAndRows()
+    Public Sub ClickingACartOrACarpetMarksItsCarpetsAndRows()
         UI.Run(Sub()
                    D.Start(Yard(), Thickness())
                    Dim u As New User
@@ -265,7 +265,7 @@ Public Class CarpetToCartTests
     End Sub
 
     <Fact>
-    Public Sub C10_CheckboxesFilterTheCarpetList()
+    Public Sub CheckboxesFilterTheCarpetList()
         UI.Run(Sub()
                    D.Start(Yard())
                    W.CHK_CarpNotInCart.Checked = False
@@ -281,7 +281,7 @@ Public Class CarpetToCartTests
     End Sub
 
     <Fact>
-    Public Sub C11_SettingsGridSavesNamesAndRefusesForbiddenCharacters()
+    Public Sub SettingsGridSavesNamesAndRefusesForbiddenCharacters()
         UI.Run(Sub()
                    D.Start(Yard())
                    Dim u As New User
@@ -297,7 +297,7 @@ Public Class CarpetToCartTests
     End Sub
 
     <Fact>
-    Public Sub C12_ClosingSavesThePathsAndTheNextOpenRestoresThem()
+    Public Sub ClosingSavesThePathsAndTheNextOpenRestoresThem()
         UI.Run(Sub()
                    D.Start(Yard())
                    Dim doc = Application.DocumentManager.MdiActiveDocument
@@ -316,7 +316,7 @@ Public Class CarpetToCartTests
     End Sub
 
     <Fact>
-    Public Sub C13_MarkPointDrawsRedCirclesReplacingEarlierMarkers()
+    Public Sub MarkPointDrawsRedCirclesReplacingEarlierMarkers()
         UI.Run(Sub()
                    Dim db = New D().Open().Database
                    For Each points In {New Point3d() {New Point3d(1, 2, 0), New Point3d(3, 4, 0)}, New Point3d() {New Point3d(5, 6, 0)}}

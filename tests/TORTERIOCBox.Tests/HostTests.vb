@@ -3,7 +3,7 @@ Imports Bricscad.ApplicationServices
 Imports TORTERIO.CBox
 Imports TORTERIO.TORTERIOTools
 
-''' <summary>H1 and H2: the items as the host lists and runs them.</summary>
+''' <summary>The items as the host lists and runs them.</summary>
 Public Class HostTests
 
     Private Shared Function Items() As List(Of CBoxBase)
