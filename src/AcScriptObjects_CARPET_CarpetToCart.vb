@@ -162,7 +162,6 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
 
         Dim ret As Boolean = True
-        Dim db As Database = AcadDoc.Database
         Dim trACT As Transaction = Nothing
         Dim selLine As SelectionSet = selectLine(AcadDoc, False)
 
@@ -653,7 +652,6 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                 For Each carpJObjPair As KeyValuePair(Of Integer, myPtObjPair) In Objects
                     Dim objId As ObjectId = carpJObjPair.Value.ObjID
                     If objId.IsValid Then
-                        Dim position As Point3d = carpJObjPair.Value.Position
                         Dim index As Integer = carpJObjPair.Key
                         ' Opened for write because the cart attributes may be written below.
                         carpObj = TryCast(TrAct.GetObject(objId, OpenMode.ForWrite), BlockReference)
@@ -1234,16 +1232,16 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
 
             tr1 = acDB.TransactionManager.StartTransaction
 
-            Dim lineLayerName As String = AppSettings.getSharedInstance.CarpLayerName
-            Dim lineLayerId As ObjectId = CBoxToolsCAD.createLayer(tr1, acDB, lineLayerName, False)
-            Dim lineLayerDef As LayerTableRecord = TORTERIOAcTools.getLayerDef(tr1, acDB, lineLayerName, OpenMode.ForRead)
+            Dim carpLayerName As String = AppSettings.getSharedInstance.CarpLayerName
+            Dim carpLayerId As ObjectId = CBoxToolsCAD.createLayer(tr1, acDB, carpLayerName, False)
+            Dim carpLayerDef As LayerTableRecord = TORTERIOAcTools.getLayerDef(tr1, acDB, carpLayerName, OpenMode.ForRead)
 
             TORTERIOAcConn.AcSetFocus()
 
             Dim carpNaming As String = AppSettings.getSharedInstance.CarpBlockname
 
             'select line, by same layer as cart
-            Dim vertSelection As SelectionSet = selectLine(acDoc, False, AppSettings.getSharedInstance.CartLine_Layername)
+            Dim lineSelection As SelectionSet = selectLine(acDoc, False, AppSettings.getSharedInstance.CartLine_Layername)
             Dim found As Boolean = False
 
             Dim carpId As ObjectId = TORTERIOAcTools.selectSingle_byBlockNames(tr1, acDoc, carpNaming, "Teppich wählen: ")
@@ -1261,13 +1259,13 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                 Next
                 ' The roll start must be read before the rotation, because it is what identifies
                 ' the vertex to move.
-                Dim vertexMidPoint As Point3d = getRollStart(tr1, carp)
+                Dim rollStartPt As Point3d = getRollStart(tr1, carp)
 
 
                 ' Dynamic angles are in radians, so adding pi turns the block by 180 degrees.
                 prop.Value = CDbl(prop.Value) + Math.PI
-                If vertSelection IsNot Nothing Then
-                    For Each lineId As ObjectId In vertSelection.GetObjectIds
+                If lineSelection IsNot Nothing Then
+                    For Each lineId As ObjectId In lineSelection.GetObjectIds
                         If lineId.IsValid AndAlso lineId.IsErased = False Then
 
                             Dim cartLine As Polyline = tr1.GetObject(lineId, OpenMode.ForWrite)
@@ -1275,7 +1273,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                             'move vertex
                             For k As Integer = 0 To cartLine.NumberOfVertices - 1
                                 ' Only the first vertex found across all lines is moved.
-                                If cartLine.GetPoint3dAt(k).IsEqualTo(vertexMidPoint) Then
+                                If cartLine.GetPoint3dAt(k).IsEqualTo(rollStartPt) Then
                                     ' Read again after the rotation to get the new roll start.
                                     cartLine.SetPointAt(k, getRollStart(tr1, carp).Convert2d(New Plane()))
                                     found = True
@@ -1323,7 +1321,7 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
     ''' </summary>
     Friend Shared Function insertBlock(ByVal Form As F_CARPET_CarpetToCart) As Boolean
         Dim ret As Boolean = True
-        Dim dwgBlockReference As BlockTableRecord = Nothing
+        Dim cartBlockDef As BlockTableRecord = Nothing
         Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim acCurDB As Database = acDoc.Database
         Dim acCurEd As Editor = acDoc.Editor
@@ -1349,11 +1347,6 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                 Dim newLayid As ObjectId = TORTERIOAcTools.createLayer(trACT, acCurDB, AppSettings.getSharedInstance.CartLayername, 7, -1, 0, "", True, True, 0)
                 acCurDB.Clayer = newLayid
 
-                Dim myDwg As String = My.Computer.FileSystem.CombinePath(My.Application.Info.DirectoryPath, "..\..\Symbols\TORTERIO_CarpetToCart\" & AppSettings.getSharedInstance.CartBlockname)
-                If myDwg.ToUpper.EndsWith(".DWG") = False Then
-                    myDwg &= ".dwg"
-                End If
-
                 Dim objId As ObjectId = CBoxToolsCAD.getBlockDefByBlockName(AppSettings.getSharedInstance.CartBlockname, True, True, acCurDB, trACT)
 
                 If objId.IsValid AndAlso objId.IsErased = False Then
@@ -1366,16 +1359,16 @@ Public Class AcScriptObjects_CARPET_CarpetToCart
                     End If
                 End If
 
-                If dwgBlockReference IsNot Nothing Then
+                If cartBlockDef IsNot Nothing Then
 
                     Dim cartBlockRef As BlockReference = Nothing
-                    cartBlockRef = New BlockReference(dInsPt, dwgBlockReference.ObjectId)
+                    cartBlockRef = New BlockReference(dInsPt, cartBlockDef.ObjectId)
                     curSpace.AppendEntity(cartBlockRef)
                     trACT.AddNewlyCreatedDBObject(cartBlockRef, True)
 
                     ' Append attributes from the block definition
-                    If dwgBlockReference.HasAttributeDefinitions() Then
-                        For Each attObjId As ObjectId In dwgBlockReference
+                    If cartBlockDef.HasAttributeDefinitions() Then
+                        For Each attObjId As ObjectId In cartBlockDef
                             Dim attdef As DBObject = trACT.GetObject(attObjId, OpenMode.ForRead)
                             Dim attDefinition As AttributeDefinition = TryCast(attdef, AttributeDefinition)
                             If attDefinition IsNot Nothing Then

@@ -1499,8 +1499,6 @@ Partial Friend Class F_CARPET_BlockToLayout
                     End Select
 
                     If Not tBlRef Is Nothing Then ' Guard Clause
-                        Dim bName As String = tBlRef.Name
-
                         ' The clone is moved back by the inverse block transform, so its extents
                         ' measure the block in its own definition space. Insertion point, rotation
                         ' and scale of the reference do not change the size: a block drawn 4000 x
@@ -1528,16 +1526,16 @@ Partial Friend Class F_CARPET_BlockToLayout
                         tLength = Math.Round((tExtents3D.MaxPoint.X - tExtents3D.MinPoint.X), 6)
                         tWidth = Math.Round(tExtents3D.MaxPoint.Y - tExtents3D.MinPoint.Y, 6)
 
-                        Dim strName As String = ""
+                        Dim tDisplayTag As String = ""
 
                         ' The tag used for the display name comes from the textbox, then
                         ' pDisplayName, then the fixed tag "Unbekannt".
                         If Not String.IsNullOrWhiteSpace(TB_DisplayName.Text) Then
-                            strName = TB_DisplayName.Text
+                            tDisplayTag = TB_DisplayName.Text
                         ElseIf Not String.IsNullOrWhiteSpace(pDisplayName) Then
-                            strName = pDisplayName
+                            tDisplayTag = pDisplayName
                         Else
-                            strName = "Unbekannt"
+                            tDisplayTag = "Unbekannt"
                         End If
 
                         Dim tFilterListToUpper As New List(Of String)
@@ -1564,7 +1562,7 @@ Partial Friend Class F_CARPET_BlockToLayout
                                     If AR.Tag.ToUpper = "FARBE" Then
                                         tColor = AR.TextString
                                     End If
-                                    If AR.Tag.ToUpper = strName.ToUpper Then
+                                    If AR.Tag.ToUpper = tDisplayTag.ToUpper Then
                                         tShowName = AR.TextString
                                     End If
                                 End If
@@ -1630,7 +1628,6 @@ Partial Friend Class F_CARPET_BlockToLayout
     End Function
     Private Function redirectLayout(ByVal TargetBlRef As String) As Boolean
         Dim tSuccess As Boolean = True
-        Dim tVPCreate As Boolean = False
         Dim tDocument As Document = Application.DocumentManager.MdiActiveDocument
         Dim tDB As Database = tDocument.Database
         Dim tDocLock As DocumentLock = Nothing

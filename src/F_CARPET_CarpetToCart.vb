@@ -311,12 +311,12 @@ Friend Class F_CARPET_CarpetToCart
                 ' Val reads only the leading number, so "12 (leer)" gives 12 and text without a
                 ' leading number gives 0.
                 Dim tmpCartNo As Integer = Val(Me.LB_Lines.SelectedItem.ToString)
-                Dim tmpInd_list As New List(Of Integer)
+                Dim tmpIndList As New List(Of Integer)
                 For ind As Integer = 0 To Me.LSTV_Carpets.Items.Count - 1
                     Dim tmpPos As String = Me.LSTV_Carpets.Items.Item(ind).Text
                     If Me.tOnLineCarpList.ContainsKey(tmpPos) Then
                         If Me.tOnLineCarpList(tmpPos).Cart = tmpCartNo Then
-                            tmpInd_list.Add(ind)
+                            tmpIndList.Add(ind)
                         End If
                     End If
                 Next
@@ -327,14 +327,14 @@ Friend Class F_CARPET_CarpetToCart
                         tmpLvItm.BackColor = Color.White
                     End If
                 Next
-                For Each listInd As Integer In tmpInd_list
+                For Each listInd As Integer In tmpIndList
                     Me.LSTV_Carpets.Items.Item(listInd).BackColor = Color.LightSteelBlue
                 Next
-                If tmpInd_list.Count > 0 Then
+                If tmpIndList.Count > 0 Then
                     ' Changing the selection raises SelectedIndexChanged, which recolours the grid
                     ' while MultiSelect is still on.
-                    Me.LSTV_Carpets.Items(tmpInd_list(0)).Selected = True
-                    Me.LSTV_Carpets.EnsureVisible(tmpInd_list(0))
+                    Me.LSTV_Carpets.Items(tmpIndList(0)).Selected = True
+                    Me.LSTV_Carpets.EnsureVisible(tmpIndList(0))
                 End If
             Catch ex As Exception
                 If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
