@@ -35,18 +35,8 @@ Partial Friend Class F_CARPET_BlockToLayout
         Dim tLayerFilter As String = My.Settings.BlockToLayout___LayerFilter
 
         If Not String.IsNullOrWhiteSpace(tLayoutPath) AndAlso My.Computer.FileSystem.FileExists(tLayoutPath) Then
-            ' Setting the text raises TB_LayoutsPath_TextChanged, which already runs
-            ' B_ImportLayouts_Click, so the template can be read more than once while loading.
+            ' Setting the text raises TB_LayoutsPath_TextChanged, which runs B_ImportLayouts_Click.
             TB_LayoutsPath.Text = tLayoutPath
-            If tLayoutPath.ToLower.EndsWith(".dwg") Then
-                Dim tNewPLayoutDict = importLayouts(tLayoutPath)
-                If tNewPLayoutDict IsNot Nothing Then
-                    pLayoutDict = tNewPLayoutDict
-                    For Each tEntry In tNewPLayoutDict
-                        LB_Layouts.Items.Add(tEntry.Key)
-                    Next
-                End If
-            End If
         End If
         'Attribute und Attributfilter
         If Not String.IsNullOrWhiteSpace(tAttrFilter1) Then
@@ -64,7 +54,7 @@ Partial Friend Class F_CARPET_BlockToLayout
 
         ' Runs after the filter boxes are filled, so the block list uses the restored filters.
         ' The handlers are called directly: PerformClick does nothing while the form is not yet
-        ' visible. The import clears the list that the text change and the lines above filled.
+        ' visible. The import clears the list that the text change filled.
         B_RefreshCurrent_Click(B_RefreshCurrent, EventArgs.Empty)
 
         If Not String.IsNullOrWhiteSpace(TB_LayoutsPath.Text) Then
